@@ -6,7 +6,7 @@ Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.HtmlControls
 Imports System.Web.UI.WebControls
-Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Sysatro.CAS.Domain
 
 Partial Class Theatre_THprint
     Inherits System.Web.UI.Page

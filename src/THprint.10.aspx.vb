@@ -24,7 +24,7 @@ Partial Public Class Theatre_THprint
             ' repeater binds the copy.
             Dim Tbldt As DataTable = objDt.Copy
             Tbldt.Columns.Add("Remarks")
-            Tbldt.Columns.Add("TBC_RESCHEDULE")
+            Tbldt.Columns.Add("SRC_RESCHEDULE")
             ' The dialog is bound and opened only when the request has more than one surgery. With
             ' one surgery or none, nothing is bound and False is returned.
             If objDt.Rows.Count > 1 Then

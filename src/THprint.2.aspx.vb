@@ -6,7 +6,7 @@ Imports System.Web
 Imports System.Web.Mail
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Sysatro.CAS.Domain
 Imports System.Data.SqlClient
 Imports System.ComponentModel
 Imports System.Web.Services
@@ -20,8 +20,8 @@ Partial Class Theatre_THprint
 
     Inherits System.Web.UI.Page
     Private Sub SurgeryRequestPrint()
-        Dim insBLL As Cylaza.Mediware.CAS.Domain.InsuranceBLL = New Cylaza.Mediware.CAS.Domain.InsuranceBLL()
-        Dim ptBLL As Cylaza.Mediware.CAS.Domain.PatientBLL = New Cylaza.Mediware.CAS.Domain.PatientBLL()
+        Dim insBLL As Cylaza.Sysatro.CAS.Domain.InsuranceBLL = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL()
+        Dim ptBLL As Cylaza.Sysatro.CAS.Domain.PatientBLL = New Cylaza.Sysatro.CAS.Domain.PatientBLL()
         Dim hllBLL As HospitalBLL = New HospitalBLL()
         Dim ptNoData As System.Data.DataTable = New System.Data.DataTable()
         Dim allText As String = ""
@@ -34,7 +34,7 @@ Partial Class Theatre_THprint
         Try
             spTitle.InnerText = "SURGERY REQUEST REPORT"
             Dim vpt_no As String = Request("pt_no")
-            Dim path = String.Concat(Server.MapPath("~"), "\html\")
+            Dim path = String.Concat(Server.MapPath("~"), "/html/")
             Dim file As System.IO.FileInfo = New System.IO.FileInfo(path & "SurgeryRequestReport.html")
             Dim sr As StreamReader = file.OpenText()
             allText = Server.HtmlDecode(sr.ReadToEnd())
@@ -42,7 +42,7 @@ Partial Class Theatre_THprint
             ptNoData = ptBLL.GetPatientById(Request("PT_NO"), "", "", "", "")
             If (Request("DoCode").Length > 0) Then doData = doBll.GetDatatable("A.DO_CODE = '" + Request("DoCode").Replace("'", "''") + "'", "", "", "")
             If (ptNoData.Rows.Count > 0) Then
-                gen.HospitalInformation(allText, "")
+                HospitalInformationIncReport(allText, "")
                 allText = allText.Replace("[PatientID]", HtmlText(CStr(ptNoData.Rows(0).Item("PT_NO"))))
                 allText = allText.Replace("[PatientName]", HtmlText(StrConv(ptNoData.Rows(0).Item("PTC_TITLE").ToString().Replace(".", "") + ". " & ptNoData.Rows(0).Item("PTC_PTNAME"), VbStrConv.ProperCase, 0)))
                 If Not IsDBNull(ptNoData.Rows(0).Item("PTC_LOADD1")) And Not IsDBNull(ptNoData.Rows(0).Item("PTC_LOADD2")) Then
@@ -295,7 +295,7 @@ Partial Class Theatre_THprint
             End If
             allText = allText.Replace("[Payment]", sbDiagText)
 
-            Dim dt As System.Data.DataTable = New Cylaza.Mediware.CAS.Domain.LabResultBLL().GetLabTechnicianSignatures("D"c)
+            Dim dt As System.Data.DataTable = New Cylaza.Sysatro.CAS.Domain.LabResultBLL().GetLabTechnicianSignatures("D"c)
             Dim sdr As DataRow() = dt.Select("[DO_CODE]='" & Request("DoCode").ToString().Replace("'", "''") & "'")
             Dim img As String = ""
             If Not IsNothing(sdr) AndAlso sdr.Count > 0 Then
@@ -312,10 +312,6 @@ Partial Class Theatre_THprint
             gencatch.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
-
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
 
 #Region " Designer Generated Variable Declarations "
 #End Region

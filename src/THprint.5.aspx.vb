@@ -14,7 +14,7 @@ Imports System.Web.UI.HtmlControls
 Imports System.IO
 Imports Newtonsoft.Json
 Imports Cylaza.Mediware.CAS.Core.Data
-Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Sysatro.CAS.Domain
 
 Partial Class Theatre_THprint
     Inherits System.Web.UI.Page
@@ -36,7 +36,7 @@ Partial Class Theatre_THprint
             Dim sb As New StringBuilder
             ' The booking number is passed already wrapped in single quotes, with embedded quotes
             ' doubled. Nothing becomes '' and O'1 becomes 'O''1'.
-            dtDetails = New Cylaza.Mediware.CAS.Domain.TheaterBLL().GetAnaestAndSurgensForBookingInfo(Trim(Session("HoCode")), "'" & If(TBslno, "").Replace("'", "''") & "'")
+            dtDetails = New Cylaza.Sysatro.CAS.Domain.TheaterBLL().GetAnaestAndSurgensForBookingInfo(Trim(Session("HoCode")), "'" & If(TBslno, "").Replace("'", "''") & "'")
             ' When no records come back at all, the Else branch blanks every placeholder and hides
             ' the booking row.
             If dtDetails.Rows.Count > 0 Then

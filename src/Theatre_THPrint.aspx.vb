@@ -1,6 +1,6 @@
 Imports System.IO
 Imports System.Web
-Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Sysatro.CAS.Domain
 Imports System.Web.UI.WebControls
 Imports System.Text
 
@@ -37,7 +37,7 @@ Partial Class Theatre_THprint
             objGenFunction.ConvertToDate(fromDate, fDate, "dd/MM/yyyy")
             objGenFunction.ConvertToDate(ToDate, tDate, "dd/MM/yyyy")
 
-            dtCommon = New Cylaza.Mediware.CAS.Domain.TheaterBLL().GetOTBookingStatusMainDetails(Theatre, fDate, tDate)
+            dtCommon = New Cylaza.Sysatro.CAS.Domain.TheaterBLL().GetOTBookingStatusMainDetails(Theatre, fDate, tDate)
 
             Dim ProgClass As String
             Dim Status As Boolean
@@ -113,7 +113,7 @@ Partial Class Theatre_THprint
                     ' One call fetches the staff, equipment and diagnosis rows for the listed
                     ' bookings. Each booking then picks out its own rows below by filtering on
                     ' TB_SLNO, instead of querying once per booking.
-                    dtAnaestAndSurgens = New Cylaza.Mediware.CAS.Domain.TheaterBLL().GetAnaestAndSurgensForBookingInfo(Trim(Session("HoCode")), strLocation)
+                    dtAnaestAndSurgens = New Cylaza.Sysatro.CAS.Domain.TheaterBLL().GetAnaestAndSurgensForBookingInfo(Trim(Session("HoCode")), strLocation)
 
 
                     For Each dr1 As DataRow In dr
@@ -440,15 +440,6 @@ Partial Class Theatre_THprint
             objGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
-
-    ''' <summary>
-    ''' Convert.ToString turns Nothing and DBNull into an empty string, so missing column values
-    ''' print as blank rather than failing. Every database value is HTML-encoded before it is
-    ''' written into the markup.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
 
 #End Region
 
