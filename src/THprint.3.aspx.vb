@@ -385,9 +385,10 @@ Partial Class Theatre_THprint
                 Else
                     ' When the patient has no insurance flag, the booking-level insurance for the
                     ' request's Tbslno is used.
+                    ' It comes as markup whose values are encoded already.
                     Dim Insur = getInsuranceIfExists(Request("Tbslno"))
                     If Len(Trim(Insur.ToString)) > 0 Then
-                        Insurance = Insurance & HttpUtility.HtmlEncode(Trim(Insur.ToString))
+                        Insurance = Insurance & Trim(Insur.ToString)
                     End If
                 End If
 
