@@ -550,13 +550,13 @@ Partial Class Theatre_THprint
                 End If
                 strBuilder.AppendLine("</table>")
 
-                ' Surgery details and both staff lists are written only when the first row has a
-                ' surgeon name. When it is null, this whole block is skipped.
+                ' The details table must be placed into content here, before the builder is cleared
+                ' for the surgeon list.
+                content = content.Replace("[SurgeryDetails]", strBuilder.ToString)
+                ' Both staff lists are written only when the first row has a surgeon name, that is
+                ' when the request has a team; without one they print empty.
                 If Not IsDBNull(dtPatSgrReqInfo.Rows(0)("SurgenName")) Then
                     content = content.Replace("[SurgeryHead]", "Surgery")
-                    ' The details table must be placed into content here, before the builder is
-                    ' cleared for the surgeon list.
-                    content = content.Replace("[SurgeryDetails]", strBuilder.ToString)
 
                     strBuilder.Clear()
                     strBuilder.AppendLine("<h2 style='text-transform:none;font-weight: 600;' class='PrintSubTitle'>Surgeon(s)</h2>")
@@ -726,6 +726,9 @@ Partial Class Theatre_THprint
                         content = content.Replace("[Anaesthesiologist]", "")
                     End If
 
+                Else
+                    content = content.Replace("[Surgeons]", "")
+                    content = content.Replace("[Anaesthesiologist]", "")
                 End If
 
 

@@ -78,9 +78,11 @@ Public Module Rows
         Return Add("patient", "pt_no, ptc_title, ptc_ptname, ptc_sex, ptd_dob", "Mr.", name, sex, Date.Today.AddYears(-34).AddMonths(-2).AddDays(-5))
     End Function
 
-    ''' <summary>A hospital other than H1, with its print settings off.</summary>
+    ''' <summary>A hospital other than H1, listed after it, with its print settings off.</summary>
     Public Function AddHospital() As String
-        Return Add("hospital", "ho_code, ho_name", "Other Hospital")
+        Dim key As String = NewKey("T")
+        Insert("hospital", "ho_code, ho_name", key, "Other Hospital")
+        Return key
     End Function
 
     ''' <summary>A booking of hospital hoCode, booked two days before it is scheduled.</summary>
