@@ -155,7 +155,7 @@ Public Class SurgeryRequestTests
                                            "E", "SS", "Y", "right breast", "two units ready", "Y", 2, "O+", "Y", "aspirin", 7)
         Insert("surgreqsurgery", "sr_slno, sr_code, srn_hours", request, Add("surgery", "sr_code, src_desc", "lymph node biopsy"), 0.5D)
         Insert("surgreqequipment", "sr_slno, eq_code", request, Add("equipment", "eq_code, eq_name", "Cautery"))
-        Dim signature As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAIAAACQd1PeAAAADElEQVR4nGP4//8/AAX+Av4N70a4AAAAAElFTkSuQmCC")
+        Dim signature As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAAAAAA6fptVAAAACklEQVR4nGNgAAAAAgABSK+kcQAAAABJRU5ErkJggg==")
         Insert("signature", "sg_kind, sg_code, sg_image", "D", Surgeon, signature)
 
         Dim printed As String = Report(patient, Surgeon, request)

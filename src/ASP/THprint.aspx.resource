@@ -4,8 +4,9 @@ function SetDialog() { document.getElementById('PrintAreaDiv').style.display = '
  document.getElementById('DivListSurgeryDetails').style.display = ''; }
                                        var sPrintPage = '';
 function ShowError(title, message) { var d = document.createElement('div'); d.className = 'ErrorMessage';
- d.appendChild(document.createTextNode(title + ': ' + message)); document.body.insertBefore(d, document.body.firstChild); }
-                                                                                                 window.onload = function () { if ('' == 'P') { window.print(); } };
+ d.appendChild(document.createTextNode(title + ': ' + message)); document.body.insertBefore(d, document.body.firstChild);
+ if (document.getElementById('tblSurgeryList')) { SetDialog(); } }
+                               window.onload = function () { if ('' == 'P') { window.print(); } };
         // The close image closes the preview: the parent window's dialog when there is one, else the window.
         function ClosePreview() {
             var p = window.parent;
