@@ -76,7 +76,7 @@ Public Class BookingListTests
         Dim html As String = GetText(SignIn(), ListUrl("1990-01-01", "02/01/1990"))
 
         Assert.DoesNotContain("THEATRE BOOKING LIST", PrintArea(html))
-        Assert.Contains("Invalid from date", File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "src", "App_Data", "ErrorLog.txt")))
+        Assert.Contains("Invalid from date", File.ReadAllText(SiteFile("App_Data", "ErrorLog.txt")))
     End Sub
 
 End Class

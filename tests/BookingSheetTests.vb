@@ -35,7 +35,7 @@ Public Class BookingSheetTests
         Insert("theatbookdiagnosis", "tb_slno, ic_code, diaglevel, diagtype", booking, diagnosis, "primary", "final")
 
         Dim html As String = Sheet("H1", patient, booking, admission)
-        Dim printed As String = Regex.Replace(PrintArea(html), "\s+", " ")
+        Dim printed As String = Flat(html)
 
         Assert.DoesNotMatch("\[[A-Za-z]+\]", printed)
         Assert.DoesNotContain("ShowError('Error'", html)
@@ -97,7 +97,7 @@ Public Class BookingSheetTests
         Execute("update theatbookteam set src_sternalclosure = 'Y' where tb_slno = @p0", booking)
 
         Dim html As String = Sheet(hospital, patient, booking, "")
-        Dim printed As String = Regex.Replace(PrintArea(html), "\s+", " ")
+        Dim printed As String = Flat(html)
 
         Assert.DoesNotMatch("\[[A-Za-z]+\]", printed)
         Assert.Contains("United India<br />(Gold)</span> <b><br/>Policy No : </b><span style='color:#000;'>UI-9</span>", printed)

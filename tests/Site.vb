@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Net
 Imports System.Net.Http
+Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
 Imports Npgsql
 
@@ -52,14 +53,24 @@ Public Module Site
 
     ''' <summary>The site's own connection string, from src/web.config.</summary>
     Private Function ConnectionString() As String
-        Dim config As XDocument = XDocument.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "src", "web.config"))
+        Dim config As XDocument = XDocument.Load(SiteFile("web.config"))
         Return config.Descendants("add").First(Function(e) e.Attribute("name").Value = "Theatre").Attribute("connectionString").Value
+    End Function
+
+    ''' <summary>A file of the site, by its path under src/.</summary>
+    Public Function SiteFile(ByVal ParamArray parts() As String) As String
+        Return Path.Combine({AppDomain.CurrentDomain.BaseDirectory, "..", "..", "src"}.Concat(parts).ToArray())
     End Function
 
     ''' <summary>The text of the print area: what the page printed, markup included.</summary>
     Public Function PrintArea(ByVal html As String) As String
         Dim start As Integer = html.IndexOf("<div id=""PrintAreaDiv""")
         Return html.Substring(start, html.IndexOf("<div id=""DivListSurgeryDetails""") - start)
+    End Function
+
+    ''' <summary>The print area with every run of white space folded to one space.</summary>
+    Public Function Flat(ByVal html As String) As String
+        Return Regex.Replace(PrintArea(html), "\s+", " ")
     End Function
 
 End Module

@@ -17,10 +17,6 @@ Public Class SurgeryRequestTests
         Return Page & "Page=SurgeryReqDetails&SrSlno=" & request & "&UniSrSlno=" & uniqueNo & "&PT_NO=" & patient & "&IP_NO=" & ipNo
     End Function
 
-    Private Shared Function Flat(ByVal html As String) As String
-        Return Regex.Replace(PrintArea(html), "\s+", " ")
-    End Function
-
     <Fact>
     Public Sub DetailsOfOneRequestPrintPatientBedRequestAndTeam()
         Dim patient As String = AddPatient("sara thomas", "F")
