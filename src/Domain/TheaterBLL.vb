@@ -87,7 +87,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
         ''' </summary>
         Public Function GetInsurancePatient(ByVal ptNo As String, ByVal ipop As String, ByVal serialNo As String) As DataTable
             Return Query("select ins_tpa as ""TPANAME"", ins_company as ""INSCOMPANY"", ins_policyname as ""POLICYNAME"", ins_policyno as ""INS_POLICYNO"", " &
-                         "ind_pto as ""IND_PTO"" from insurance where pt_no = @p0 and case @p1 when 'IP' then ip_no = @p2 when 'OP' then vsc_slno = @p2 " &
+                         "to_char(ind_pto, 'DD/MM/YYYY') as ""IND_PTO"" from insurance where pt_no = @p0 and case @p1 when 'IP' then ip_no = @p2 when 'OP' then vsc_slno = @p2 " &
                          "else false end order by ins_slno", ptNo, ipop, serialNo)
         End Function
 
