@@ -110,7 +110,7 @@ Partial Class Theatre_THprint
                     sbInsurance.AppendLine("</td>")
                     If Not IsDBNull(dtInsurance.Rows(i)("TPANAME")) Then
                         ' StrConv converts the field to text and applies proper case. This is done
-                        ' to every column, including the policy number.
+                        ' to every column but the policy number, which prints as it is.
                         sbInsurance.AppendLine("<td style='width:15%;height:3%;'>" & StrConv(dtInsurance.Rows(i)("TPANAME"), VbStrConv.ProperCase) & " </td>")
                     Else
                         sbInsurance.AppendLine("<td style='width:15%;height:3%;'></td>")
@@ -126,7 +126,7 @@ Partial Class Theatre_THprint
                         sbInsurance.AppendLine("<td style='width:15%;height:3%;'></td>")
                     End If
                     If Not IsDBNull(dtInsurance.Rows(i)("INS_POLICYNO")) Then
-                        sbInsurance.AppendLine("<td style='width:15%;height:3%;'>" & StrConv(dtInsurance.Rows(i)("INS_POLICYNO"), VbStrConv.ProperCase) & " </td>")
+                        sbInsurance.AppendLine("<td style='width:15%;height:3%;'>" & dtInsurance.Rows(i)("INS_POLICYNO") & " </td>")
                     Else
                         sbInsurance.AppendLine("<td style='width:15%;height:3%;'></td>")
                     End If

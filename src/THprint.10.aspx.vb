@@ -78,7 +78,7 @@ Partial Public Class Theatre_THprint
             If PT_NO.Trim.Length > 0 Then
                 DtPatDetails = objPatient.GetPatientById(PT_NO, "", "", "", "")
             End If
-            ' [PatientName] and [AgeGender] are replaced only when a patient row is found.
+            ' [PatientName] and [AgeGender] are filled when a patient row is found, else blanked.
             If DtPatDetails.Rows.Count > 0 Then
                 ' Dots in the title are removed and a single ". " is added before proper-casing,
                 ' so "MR." and "X Y" become "Mr. X Y".
@@ -105,7 +105,9 @@ Partial Public Class Theatre_THprint
                     Gender = Gender & DtPatDetails.Rows(0).Item("PTN_DAYAGE") & "D"
                 End If
                 str_header = str_header.Replace("[AgeGender]", Server.HtmlEncode(If(IsDBNull(Gender), "", Gender)))
-
+            Else
+                str_header = str_header.Replace("[PatientName]", "")
+                str_header = str_header.Replace("[AgeGender]", "")
             End If
             ' Every branch replaces the bed and admission placeholders, blanking them when there
             ' is no IP number or no bed row.

@@ -203,12 +203,12 @@ Partial Class Theatre_THprint
                     strsurgery.AppendLine("Priority </td>")
                     strsurgery.AppendLine("<td style='width:10%;text-align:left;font-weight: 600;'>")
                     ' Only H, L and E have their own wording. Every other code prints as
-                    ' Emergency.
-                    If (dtsurgreqinfo.Rows(0)("SRC_PRIORITY")) = "H" Then
+                    ' Emergency, and so does a request without one.
+                    If (dtsurgreqinfo.Rows(0)("SRC_PRIORITY").ToString()) = "H" Then
                         strsurgery.AppendLine("Urgent")
-                    ElseIf (dtsurgreqinfo.Rows(0)("SRC_PRIORITY")) = "L" Then
+                    ElseIf (dtsurgreqinfo.Rows(0)("SRC_PRIORITY").ToString()) = "L" Then
                         strsurgery.AppendLine("Normal")
-                    ElseIf (dtsurgreqinfo.Rows(0)("SRC_PRIORITY")) = "E" Then
+                    ElseIf (dtsurgreqinfo.Rows(0)("SRC_PRIORITY").ToString()) = "E" Then
                         strsurgery.AppendLine("Elective")
                     Else
                         strsurgery.AppendLine("Emergency")
@@ -727,9 +727,8 @@ Partial Class Theatre_THprint
                         strsurgery.AppendLine("</tr>")
                     End If
                 Else
-                    ' A selected request that returns no rows removes all three placeholders from
-                    ' the template at this point.
-                    _FileData = _FileData.Replace("[SurgeryDetails]", "")
+                    ' A selected request that returns no rows adds nothing; the details of the
+                    ' others still go into [SurgeryDetails] below.
                     _FileData = _FileData.Replace("[Surgeons]", "")
                     _FileData = _FileData.Replace("[Anaesthesiologist]", "")
                 End If

@@ -73,6 +73,7 @@ Partial Class Theatre_THprint
 
                 If (doData.Rows.Count > 0) Then
                     allText = allText.Replace("[AdmitingPhysician]", If(Not IsDBNull(doData.Rows(0).Item("DocName")), HtmlText(doData.Rows(0).Item("DocName").ToString()), ""))
+                    allText = allText.Replace("[DoctorName]", HtmlText(doData.Rows(0).Item("DocName")))
                     allText = allText.Replace("[DocQualification]", HtmlText(doData.Rows(0).Item("DocQualification").ToString()))
                     allText = allText.Replace("[Speciality]", HtmlText(doData.Rows(0).Item("DocSpeciality").ToString()))
                 Else
@@ -112,6 +113,10 @@ Partial Class Theatre_THprint
             If (Not (IsNothing(Request("SrSlno")))) Then
                 If Request("SrSlno").Length > 0 Then
                     ptNoData = srBLL.GetSurgeryDiagnosis(Request("SrSlno"), Request("srCode"))
+                    For Each dr1 As DataRow In ptNoData.Rows
+                        If DiagSb.Length > 0 Then DiagSb.Append(", ")
+                        DiagSb.Append(HtmlText(StrConv(dr1("ICC_DESC"), VbStrConv.ProperCase, 0)))
+                    Next
                 End If
             End If
             allText = allText.Replace("[AdmitingDiagnosis]", DiagSb.ToString())
@@ -167,11 +172,11 @@ Partial Class Theatre_THprint
                 allText = allText.Replace("[imgSurg]", If(areq.Rows(0).Item("SRC_SURGICAL") = "Y", "<img src='../img/checkmark.png' />", " "))
                 allText = allText.Replace("[imgOBS]", If(areq.Rows(0).Item("SRC_OBS") = "Y", "<img src='../img/checkmark.png' />", " "))
                 allText = allText.Replace("[imgOthers]", If(areq.Rows(0).Item("SRC_OTHER") = "Y", "<img src='../img/checkmark.png' />", " "))
-                allText = allText.Replace("[OthersRson]", HtmlText(CStr(areq.Rows(0).Item("SRC_OTHERDETAILS"))))
+                allText = allText.Replace("[OthersRson]", HtmlText(areq.Rows(0).Item("SRC_OTHERDETAILS")))
                 sbDiagText = ""
-                allText = allText.Replace("[PrimProcSite]", HtmlText(CStr(areq.Rows(0).Item("SRC_SITE"))))
-                allText = allText.Replace("[PrimProcSide]", HtmlText(CStr(areq.Rows(0).Item("SRC_SIDE"))))
-                allText = allText.Replace("[SigMEdProb]", HtmlText(CStr(areq.Rows(0).Item("SRC_SIGMEDICALPROB"))))
+                allText = allText.Replace("[PrimProcSite]", HtmlText(areq.Rows(0).Item("SRC_SITE")))
+                allText = allText.Replace("[PrimProcSide]", HtmlText(areq.Rows(0).Item("SRC_SIDE")))
+                allText = allText.Replace("[SigMEdProb]", HtmlText(areq.Rows(0).Item("SRC_SIGMEDICALPROB")))
                 allText = allText.Replace("[PatientPossition]", HtmlText(CStr(If(Not IsDBNull(areq.Rows(0).Item("SSC_DESC")), areq.Rows(0).Item("SSC_DESC"), ""))))
                 allText = allText.Replace("[PreOperativeInstruct]", HtmlText(areq.Rows(0).Item("PreOperativeInstruct").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />"))
                 Dim drEquipment As System.Data.DataTable = New TheaterBLL().GetEquipmentAssignmentsBySrNo(Session("HoCode"), Request("SrSlno"))
@@ -187,7 +192,7 @@ Partial Class Theatre_THprint
                     allText = allText.Replace("[Equipments]", "")
                 End If
 
-                allText = allText.Replace("[SpecialRequirement]", HtmlText(CStr(areq.Rows(0).Item("SRC_REMARKS"))))
+                allText = allText.Replace("[SpecialRequirement]", HtmlText(areq.Rows(0).Item("SRC_REMARKS")))
                 allText = allText.Replace("[OtherDiagnosis]", HtmlText(CStr(areq.Rows(0).Item("OtherDiagnosis") & "")))
 
                 Dim AdmittingCateory As String = ""
@@ -247,21 +252,21 @@ Partial Class Theatre_THprint
                 allText = allText.Replace("[IsolationRoomYESNO]", If(areq.Rows(0).Item("SRC_ISOLATIONROOM") = "N", "NO", "YES"))
                 allText = allText.Replace("[BloodRequiredYESNO]", If(areq.Rows(0).Item("SRC_BLOODREQUIRED") = "N", "NO", "YES"))
                 If (areq.Rows(0).Item("SRC_BLOODREQUIRED") = "Y") Then
-                    allText = allText.Replace("[display]", "style='display:inline-grid;'")
+                    allText = New RegularExpressions.Regex("\[display\]").Replace(allText, "style='display:inline-grid;'", 1)
                     allText = allText.Replace("[NoofUnits]", If(IsDBNull(areq.Rows(0).Item("SRN_BLOODREQUNITS")), "", HtmlText(areq.Rows(0).Item("SRN_BLOODREQUNITS"))))
                     allText = allText.Replace("[Type]", If(IsDBNull(areq.Rows(0).Item("SRC_BLOODREQTYPE")), " ", HtmlText(areq.Rows(0).Item("SRC_BLOODREQTYPE"))))
                 Else
-                    allText = allText.Replace("[display]", "style='display:none;'")
+                    allText = New RegularExpressions.Regex("\[display\]").Replace(allText, "style='display:none;'", 1)
                     allText = allText.Replace("[NoofUnits]", "")
                     allText = allText.Replace("[Type]", "")
                 End If
                 If (areq.Rows(0).Item("Prc_Anticoagmedication") = "Y") Then
-                    allText = allText.Replace("[display]", "style='display:inline-grid;'")
+                    allText = New RegularExpressions.Regex("\[display\]").Replace(allText, "style='display:inline-grid;'", 1)
                     allText = allText.Replace("[Anticoagulant]", "Yes")
                     allText = allText.Replace("[MedicineName]", If(IsDBNull(areq.Rows(0).Item("Prc_Medicines")), "", HtmlText(areq.Rows(0).Item("Prc_Medicines"))))
                     allText = allText.Replace("[NoofDays]", If(IsDBNull(areq.Rows(0).Item("Prn_Stopmedicinedays")), " ", HtmlText(areq.Rows(0).Item("Prn_Stopmedicinedays"))))
                 Else
-                    allText = allText.Replace("[display]", "style='display:none;'")
+                    allText = New RegularExpressions.Regex("\[display\]").Replace(allText, "style='display:none;'", 1)
                     allText = allText.Replace("[Anticoagulant]", "No")
                     allText = allText.Replace("[MedicineName]", "")
                     allText = allText.Replace("[NoofDays]", "")
@@ -302,7 +307,7 @@ Partial Class Theatre_THprint
                 Dim img64() As Byte = CType(sdr(0)("SIG"), Byte())
                 Dim ms As New MemoryStream(img64)
                 Dim imgData As New System.Web.UI.HtmlControls.HtmlImage()
-                Dim bString As String = "data:image//png;base64," + Convert.ToBase64String(ms.ToArray, 0, ms.ToArray().Length)
+                Dim bString As String = "data:image/png;base64," + Convert.ToBase64String(ms.ToArray, 0, ms.ToArray().Length)
                 img = img + "<img src='" & bString & "' width='100' /> <br/>"
             End If
             allText = allText.Replace("[Signature]", img.ToString())
@@ -310,6 +315,7 @@ Partial Class Theatre_THprint
         Catch ex As Exception
             Dim gencatch As GenFunction = New GenFunction()
             gencatch.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            gencatch.RunScript(Me, "ShowError('Error','Print Failed ');", True)
         End Try
     End Sub
 

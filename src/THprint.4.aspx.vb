@@ -231,7 +231,7 @@ Partial Class Theatre_THprint
                 ' This call uses TB_SLNO as read from the booking row, wrapped in quotes.
                 Dim tblDuration As DataTable = New TheaterBLL().GetBookingDetailsWithTbslno("'" & objTbSlNo & "'", Session("HoCode"), "", "", "")
                 If (tblDuration.Rows.Count > 0) Then
-                    Duration = tblDuration.Rows(0).Item("Duration")
+                    Duration = tblDuration.Rows(0).Item("Duration").ToString()
                     If Not IsDBNull(tblDuration.Rows(0).Item("SR_SLNO")) Then
                         StrReqNo = tblDuration.Rows(0).Item("SR_SLNO")
                     Else

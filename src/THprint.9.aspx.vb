@@ -58,7 +58,7 @@ Partial Class Theatre_THprint
             content = content.Replace("[IPNO]", If(IsDBNull(IPNO), "", HtmlText(IPNO)))
 
             ' The patient is looked up only for a non-blank id. Otherwise dtPatient stays an empty
-            ' table and the name and age block is skipped.
+            ' table and the name and age placeholders are blanked.
             If PT_NO.Trim.Length > 0 Then
                 dtPatient = objPatBLL.GetPatientById(PT_NO, "", "", "", "")
             End If
@@ -91,6 +91,9 @@ Partial Class Theatre_THprint
                     Gender = Gender & dtPatient.Rows(0)("PTN_DAYAGE") & "D"
                 End If
                 content = content.Replace("[AgeGender]", If(IsDBNull(Gender), "", HtmlText(Gender)))
+            Else
+                content = content.Replace("[PatientName]", "")
+                content = content.Replace("[AgeGender]", "")
             End If
 
             ' Unlike PT_NO, IPNO is not trimmed, so a value of only spaces still triggers the bed

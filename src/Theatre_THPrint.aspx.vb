@@ -138,12 +138,11 @@ Partial Class Theatre_THprint
                         sb.AppendLine("<td style='white-space: normal;word-break: break-all;' width='15%'>" & HtmlText(dr1("SurgeryType")) & "</td>")
                         sb.AppendLine("</tr>")
 
-                        sb.AppendLine("<tr>")
-
 
                         ' The detail row is only built when checked is "1" and the lookup returned
                         ' a table.
                         If Not IsNothing(dtAnaestAndSurgens) And checked = "1" Then
+                            sb.AppendLine("<tr>")
                             sb.AppendLine("<td style='vertical-align:top;width:20%;white-space normal;word-break:break-all;'><table style='width: 100%;' cellspacing='0' class='CommonTable'>")
                             sb.AppendLine("<tr><td class='subheads''>Surgeon(s)</td></tr>")
                             ' One counter numbers all surgeon groups in turn, so chief, assistant,

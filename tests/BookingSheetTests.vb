@@ -48,7 +48,7 @@ Public Class BookingSheetTests
         Assert.Contains("Yes(Star Health)", printed)
         Assert.Contains("Medi Assist", printed)
         Assert.Contains("Family Floater", printed)
-        Assert.Contains("Fh-77 </td> <td style='width:15%;height:3%;'>31/03/2033 </td>", printed)
+        Assert.Contains(">FH-77 </td> <td style='width:15%;height:3%;'>31/03/2033 </td>", printed)
         Assert.Contains("Patient Stable", printed)
         Assert.Contains("Elective </td>", printed)
         Assert.Contains("10/01/2032 08:00 AM", printed)
@@ -102,7 +102,7 @@ Public Class BookingSheetTests
 
         Assert.DoesNotMatch("\[[A-Za-z]+\]", printed)
         Assert.Contains("United India<br />(Gold)</span> <b><br/>Policy No : </b><span style='color:#000;'>UI-9</span>", printed)
-        Assert.Contains("Ui-9 </td> <td style='width:15%;height:3%;'>31/12/2032 </td>", printed)
+        Assert.Contains(">UI-9 </td> <td style='width:15%;height:3%;'>31/12/2032 </td>", printed)
         Assert.Contains("<td>1 </td> <td style='border-right: 1px solid #e5e5e5;font-weight: 600;color:#f44336'> Tonsillectomy </td> <td style='border-right: 1px solid #e5e5e5;font-weight: 600;'> Tonsillectomy </td> <td style='border-right: 1px solid #e5e5e5;font-weight: 600;'> 1.5 </td>", printed)
         Assert.Contains("Adenoidectomy </td> <td style='border-right: 1px solid #e5e5e5;font-weight: 600;'> 1 </td>", printed)
         Assert.DoesNotContain("Surgery Duration", printed)

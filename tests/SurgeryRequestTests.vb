@@ -133,6 +133,14 @@ Public Class SurgeryRequestTests
         Dim none As String = PressOk(client, url, GetText(client, url))
         Assert.Contains("ShowError('Warning','Please select atleast one ');", none)
         Assert.DoesNotContain("Cataract Surgery", Flat(none))
+
+        Dim listed As String = GetText(client, url)
+        Execute("delete from surgreqsurgery where sr_slno = @p0", first)
+        Execute("delete from surgreq where sr_slno = @p0", first)
+        Dim withdrawn As String = Flat(PressOk(client, url, listed, 0, 1))
+        Assert.DoesNotMatch("\[[A-Za-z]+\]", withdrawn)
+        Assert.DoesNotContain("Cataract Surgery", withdrawn)
+        Assert.Contains("Lens Implant", withdrawn)
     End Sub
 
     Private Shared Function Report(ByVal patient As String, ByVal doctor As String, ByVal request As String) As String
@@ -146,11 +154,13 @@ Public Class SurgeryRequestTests
         Insert("allergy", "pt_no, al_kind, al_generic, al_medicine", patient, "D", "penicillin", "amoxil")
         Insert("allergy", "pt_no, al_kind, al_type, al_other", patient, "X", "food", "peanuts")
         Dim request As String = AddRequest(patient, NewKey("U"), "mastectomy", ", an_code, sp_ptcode, ss_code, src_priority, src_accomodationtype, src_medical, src_site, src_remarks, " &
-                                           "src_bloodrequired, srn_bloodrequnits, src_bloodreqtype, prc_anticoagmedication, prc_medicines, prn_stopmedicinedays",
+                                           "src_bloodrequired, srn_bloodrequnits, src_bloodreqtype",
                                            Add("anaesthesia", "an_code, anc_desc", "general"), Add("paymenttype", "sp_ptcode, spc_desc", "self pay"), Add("surgeryposition", "ss_code, ssc_desc", "supine"),
-                                           "E", "SS", "Y", "right breast", "two units ready", "Y", 2, "O+", "Y", "aspirin", 7)
+                                           "E", "SS", "Y", "right breast", "two units ready", "Y", 2, "O+")
         Insert("surgreqsurgery", "sr_slno, sr_code, srn_hours", request, Add("surgery", "sr_code, src_desc", "lymph node biopsy"), 0.5D)
         Insert("surgreqequipment", "sr_slno, eq_code", request, Add("equipment", "eq_code, eq_name", "Cautery"))
+        Insert("surgreqdiagnosis", "sr_slno, ic_code", request, Add("icd", "ic_code, icc_desc", "breast carcinoma"))
+        Insert("surgreqdiagnosis", "sr_slno, ic_code", request, Add("icd", "ic_code, icc_desc", "anaemia"))
         Dim signature As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAAAAAA6fptVAAAACklEQVR4nGNgAAAAAgABSK+kcQAAAABJRU5ErkJggg==")
         Insert("signature", "sg_kind, sg_code, sg_image", "D", Surgeon, signature)
 
@@ -167,6 +177,7 @@ Public Class SurgeryRequestTests
         Assert.Contains("<td>dr asha</td><td>Qualification</td><td>MS Ortho</td><td>Speciality</td><td>orthopaedics</td>", printed)
         Assert.Contains("1. Penicillin (Amoxil)", printed)
         Assert.Contains("Food (Peanuts)", printed)
+        Assert.Contains("<td>Diagnosis</td><td colspan=""3"">Breast Carcinoma, Anaemia</td>", printed)
         Assert.Contains("<b>mastectomy</b>", printed)
         Assert.DoesNotContain("lymph node biopsy", printed)
         Assert.Contains("Non-Confirmed", printed)
@@ -178,7 +189,7 @@ Public Class SurgeryRequestTests
         Assert.Contains("<td>Priority</td><td>Elective</td><td>Accommodation</td><td>Short Stay</td><td>Anaesthesia</td><td>general</td>", printed)
         Assert.Contains("self pay", printed)
         Assert.Contains("<span style='display:inline-grid;'>Units: 2 Type: O+</span>", printed)
-        Assert.Contains("<td>Anticoagulant</td><td>Yes</td><td>Medicine</td><td>aspirin</td>", printed)
+        Assert.Contains("<td>Anticoagulant</td><td>No</td><td colspan=""4""><span style='display:none;'>", printed)
         Assert.Contains("Special Requests", printed)
         Assert.Contains("two units ready", printed)
         Assert.Contains(Convert.ToBase64String(signature), printed)
@@ -188,7 +199,8 @@ Public Class SurgeryRequestTests
     <Fact>
     Public Sub ReportWithoutDoctorLeavesDoctorAndSignatureOut()
         Dim patient As String = AddPatient("omar ali")
-        Dim request As String = AddRequest(patient, NewKey("U"), "hip replacement", ", src_priority, src_accomodationtype", "R", "WD")
+        Dim request As String = AddRequest(patient, NewKey("U"), "hip replacement", ", src_priority, src_accomodationtype, prc_anticoagmedication, prc_medicines, prn_stopmedicinedays",
+                                           "R", "WD", "Y", "aspirin", 7)
 
         Dim printed As String = Report(patient, "", request)
 
@@ -196,8 +208,10 @@ Public Class SurgeryRequestTests
         Assert.Contains("<td>Doctor</td><td></td>", printed)
         Assert.DoesNotContain("base64", printed)
         Assert.Contains("<td>Priority</td><td>Emergency</td><td>Accommodation</td><td>Ward</td>", printed)
-        Assert.Contains("<span style='display:none;'>", printed)
-        Assert.Contains("<td>Anticoagulant</td><td>No</td>", printed)
+        Assert.Contains("<td>Site</td><td></td><td>Side</td><td></td>", printed)
+        Assert.Contains("<span style='display:none;'>Units:", printed)
+        Assert.Contains("<td>Anticoagulant</td><td>Yes</td><td colspan=""4""><span style='display:inline-grid;'>Medicine: aspirin Stop before surgery (days): 7</span>", printed)
+        Assert.DoesNotContain("Special Requests", printed)
     End Sub
 
 End Class

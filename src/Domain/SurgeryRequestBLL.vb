@@ -4,14 +4,14 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
         ''' <summary>
         ''' The surgeries of request srSlno, one row each with the request's fields, PrimarySurgery
-        ''' 'Y' on the main one. Texts the report prints as they are come back as "" for none.
+        ''' 'Y' on the main one. The accommodation type comes back as "" for none.
         ''' </summary>
         Public Function GetSurgeryRequestDetails(ByVal srSlno As String) As DataTable
             Return Query("select l.srl_primary as ""PrimarySurgery"", s.src_desc as ""SurgDesc"", v.rq_date as ""ReqDate"", v.sch_date as ""SchDate"", " &
                          "l.srn_hours as ""SurgDuration"", v.src_medical as ""SRC_MEDICAL"", v.src_surgical as ""SRC_SURGICAL"", v.src_obs as ""SRC_OBS"", " &
-                         "v.src_other as ""SRC_OTHER"", coalesce(v.src_otherdetails, '') as ""SRC_OTHERDETAILS"", coalesce(v.src_site, '') as ""SRC_SITE"", " &
-                         "coalesce(v.src_side, '') as ""SRC_SIDE"", coalesce(v.src_sigmedicalprob, '') as ""SRC_SIGMEDICALPROB"", v.ssc_desc as ""SSC_DESC"", " &
-                         "v.src_preopinstruct as ""PreOperativeInstruct"", coalesce(v.src_remarks, '') as ""SRC_REMARKS"", v.src_otherdiagnosis as ""OtherDiagnosis"", " &
+                         "v.src_other as ""SRC_OTHER"", v.src_otherdetails as ""SRC_OTHERDETAILS"", v.src_site as ""SRC_SITE"", " &
+                         "v.src_side as ""SRC_SIDE"", v.src_sigmedicalprob as ""SRC_SIGMEDICALPROB"", v.ssc_desc as ""SSC_DESC"", " &
+                         "v.src_preopinstruct as ""PreOperativeInstruct"", v.src_remarks as ""SRC_REMARKS"", v.src_otherdiagnosis as ""OtherDiagnosis"", " &
                          "v.src_priority as ""SRC_PRIORITY"", coalesce(v.src_accomodationtype, '') as ""SRC_ACCOMODATIONTYPE"", v.src_asstrequired as ""SRC_ASSTREQUIRED"", " &
                          "v.src_isolationroom as ""SRC_ISOLATIONROOM"", v.src_bloodrequired as ""SRC_BLOODREQUIRED"", v.srn_bloodrequnits as ""SRN_BLOODREQUNITS"", " &
                          "v.src_bloodreqtype as ""SRC_BLOODREQTYPE"", v.src_bloodinvestigation as ""SRC_BLOODINVESTIGATION"", " &
