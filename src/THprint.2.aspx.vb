@@ -250,23 +250,25 @@ Partial Class Theatre_THprint
             If areq.Rows.Count > 0 Then
                 allText = allText.Replace("[SurgAsistantYESNO]", If(areq.Rows(0).Item("SRC_ASSTREQUIRED") = "N", "NO", "YES"))
                 allText = allText.Replace("[IsolationRoomYESNO]", If(areq.Rows(0).Item("SRC_ISOLATIONROOM") = "N", "NO", "YES"))
+                ' Blood and anticoagulant each show or hide their own part: the first [display] is blood's.
+                Dim display As New RegularExpressions.Regex("\[display\]")
                 allText = allText.Replace("[BloodRequiredYESNO]", If(areq.Rows(0).Item("SRC_BLOODREQUIRED") = "N", "NO", "YES"))
                 If (areq.Rows(0).Item("SRC_BLOODREQUIRED") = "Y") Then
-                    allText = New RegularExpressions.Regex("\[display\]").Replace(allText, "style='display:inline-grid;'", 1)
+                    allText = display.Replace(allText, "style='display:inline-grid;'", 1)
                     allText = allText.Replace("[NoofUnits]", If(IsDBNull(areq.Rows(0).Item("SRN_BLOODREQUNITS")), "", HtmlText(areq.Rows(0).Item("SRN_BLOODREQUNITS"))))
                     allText = allText.Replace("[Type]", If(IsDBNull(areq.Rows(0).Item("SRC_BLOODREQTYPE")), " ", HtmlText(areq.Rows(0).Item("SRC_BLOODREQTYPE"))))
                 Else
-                    allText = New RegularExpressions.Regex("\[display\]").Replace(allText, "style='display:none;'", 1)
+                    allText = display.Replace(allText, "style='display:none;'", 1)
                     allText = allText.Replace("[NoofUnits]", "")
                     allText = allText.Replace("[Type]", "")
                 End If
                 If (areq.Rows(0).Item("Prc_Anticoagmedication") = "Y") Then
-                    allText = New RegularExpressions.Regex("\[display\]").Replace(allText, "style='display:inline-grid;'", 1)
+                    allText = display.Replace(allText, "style='display:inline-grid;'", 1)
                     allText = allText.Replace("[Anticoagulant]", "Yes")
                     allText = allText.Replace("[MedicineName]", If(IsDBNull(areq.Rows(0).Item("Prc_Medicines")), "", HtmlText(areq.Rows(0).Item("Prc_Medicines"))))
                     allText = allText.Replace("[NoofDays]", If(IsDBNull(areq.Rows(0).Item("Prn_Stopmedicinedays")), " ", HtmlText(areq.Rows(0).Item("Prn_Stopmedicinedays"))))
                 Else
-                    allText = New RegularExpressions.Regex("\[display\]").Replace(allText, "style='display:none;'", 1)
+                    allText = display.Replace(allText, "style='display:none;'", 1)
                     allText = allText.Replace("[Anticoagulant]", "No")
                     allText = allText.Replace("[MedicineName]", "")
                     allText = allText.Replace("[NoofDays]", "")
