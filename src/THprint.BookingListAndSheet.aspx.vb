@@ -12,9 +12,7 @@ Partial Class Theatre_THprint
     ''' </summary>
     Public Sub BookListPrint(ByVal slnos As String, ByVal frmdtstr As String, ByVal todtstr As String, ByVal toname As String)
         Dim dt As New DataTable
-        Dim dtCompany As New DataTable
         Dim sbuilderBookingList As New StringBuilder
-        Dim PatientAddresstr As String = ""
         Dim objGenFunction As New GenFunction
 
         Try
@@ -72,7 +70,6 @@ Partial Class Theatre_THprint
 
             ' After the loop, i equals the row count, so i is still 0 only when dt has no rows.
             Dim i As Integer = 0
-            Dim BlnNoData As Boolean = False
 
             If dt.Rows.Count > 0 Then
                 For i = 0 To dt.Rows.Count - 1
@@ -108,7 +105,6 @@ Partial Class Theatre_THprint
 
 
             Dim _FileData As String = ""
-            Dim PTAddress As String = ""
             Dim sHtmlFilePath As String = Server.MapPath("~") & "/html/"
             Dim htmlFile As New System.IO.FileInfo(sHtmlFilePath & "OTBookingStatus.htm")
             Dim objreader As System.IO.StreamReader = htmlFile.OpenText()
@@ -117,7 +113,7 @@ Partial Class Theatre_THprint
             _FileData = Server.HtmlDecode(objreader.ReadToEnd())
             objreader.Close()
             ' "P" blanks [BHospitalName]. The return value is always True.
-            Dim HospitalName As Boolean = HospitalInformationIncReport(_FileData, "P")
+            HospitalInformationIncReport(_FileData, "P")
             ' Hospital placeholders are replaced first. Text such as "[Address]" inside booking
             ' data is therefore not substituted afterwards.
             _FileData = _FileData.Replace("[OTData]", sbuilderBookingList.ToString())
@@ -134,16 +130,11 @@ Partial Class Theatre_THprint
     ''' fills [BHospitalName], "P" blanks it, and any other value leaves that token in place.
     ''' </summary>
     Private Function HospitalInformationIncReport(ByRef _FileData As String, ByVal processType As String) As Boolean
-        Dim objOpConsultDto As New Cylaza.Sysatro.CAS.Core.OpConsultDto
-        Dim objOpConsBLL As New Cylaza.Sysatro.CAS.Domain.OpConsultBLL
         Dim hospitalDt As New DataTable
         Dim objhosbll As New Cylaza.Sysatro.CAS.Domain.HospitalBLL
         hospitalDt = objhosbll.RetrieveAsDt()
-        Dim objPatiBLL As New Cylaza.Sysatro.CAS.Domain.PatientBLL
-        Dim dtCompany As New DataTable
 
         Dim Address As String = ""
-        Dim CompanyName As String = ""
         _FileData = _FileData.Replace("[HospitalName]", hospitalDt.Rows(0)("HospitalName"))
         If processType = "M" Then
             _FileData = _FileData.Replace("[BHospitalName]", hospitalDt.Rows(0)("HospitalName"))
@@ -209,18 +200,15 @@ Partial Class Theatre_THprint
     Public Sub THbookingInfo(ByVal PatientNo As String, ByVal TBslno As String, ByVal MHcode As String)
         Try
 
-            Dim dt As New DataTable
-            Dim objTHbll As New Cylaza.Sysatro.CAS.Domain.TheaterBLL
 
             Dim _FileData As String = ""
-            Dim PTAddress As String = ""
             Dim sHtmlFilePath As String = Server.MapPath("~") & "/html/"
             Dim htmlFile As New System.IO.FileInfo(sHtmlFilePath & "TheatreBookingInfo.htm")
             Dim objreader As System.IO.StreamReader = htmlFile.OpenText()
 
             _FileData = Server.HtmlDecode(objreader.ReadToEnd())
             objreader.Close()
-            Dim HospitalName As Boolean = HospitalInformationIncReport(_FileData, "")
+            HospitalInformationIncReport(_FileData, "")
 
 
             _FileData = _FileData.Replace("[PatientID]", HttpUtility.HtmlEncode(PatientNo))

@@ -20,15 +20,12 @@ Partial Class Theatre_THprint
     ''' equipment and diagnoses. Any exception is logged and PrintAreaDiv is not assigned.
     ''' </summary>
     Public Sub THBookingStatusDetails(ByVal fromDate As String, ByVal ToDate As String, ByVal Theatre As String, ByVal checked As String)
-        Dim dtAnaestAndSurgensForBookingInfo = New DataTable
         Dim objGenFunction As GenFunction
         Dim sb As StringBuilder
-        Dim varHtml As String
         Dim fDate As Date
         Dim tDate As Date
         Dim dtCommon = New DataTable
         sb = New StringBuilder
-        varHtml = ""
         objGenFunction = New GenFunction
 
         Try
@@ -39,8 +36,6 @@ Partial Class Theatre_THprint
 
             dtCommon = New Cylaza.Sysatro.CAS.Domain.TheaterBLL().GetOTBookingStatusMainDetails(Theatre, fDate, tDate)
 
-            Dim ProgClass As String
-            Dim Status As Boolean
             Dim myFileInfo As System.IO.FileInfo
             Dim templPath As String
             Dim sr As StreamReader
@@ -414,7 +409,6 @@ Partial Class Theatre_THprint
             End If
             sb.AppendLine("  </tbody></table>")
             sContent = ""
-            ProgClass = ""
 
 
             ' The template is read from html/OTBookingStatus.htm under the application root. The
@@ -426,7 +420,7 @@ Partial Class Theatre_THprint
             ' values are therefore not decoded back into markup.
             sContent = Server.HtmlDecode(sr.ReadToEnd())
             sr.Close()
-            Status = HospitalInformationIncReport(sContent, "P")
+            HospitalInformationIncReport(sContent, "P")
 
 
             sContent = sContent.Replace("[OTData]", sb.ToString)

@@ -70,10 +70,8 @@ Partial Class Theatre_THprint
     Public Sub fillInsuranceDetails(ByRef _FileData As String, ByVal ptno As String, Optional ByVal ipop As String = "", Optional ByVal vscslno As String = "")
         Try
 
-            Dim isactive As String
             Dim dtInsurance As New DataTable
             Dim sbInsurance As New StringBuilder
-            isactive = ""
             dtInsurance = New TheaterBLL().GetInsurancePatient(ptno, ipop, vscslno)
             Dim count As Integer = 0
             sbInsurance = New StringBuilder

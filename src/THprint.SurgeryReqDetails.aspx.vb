@@ -26,9 +26,6 @@ Partial Class Theatre_THprint
             Dim dtPatient As New DataTable
 
             Dim strBuilder As New Text.StringBuilder
-            Dim dtToPrint As New DataTable
-            Dim dtPrint As New DataTable
-            Dim Hd As String
             Dim objGenFunction As New GenFunction
             Dim objPatBLL As New PatientBLL
             Dim objInPatientBLL As New InPatientBLL
@@ -36,8 +33,6 @@ Partial Class Theatre_THprint
             Dim dtPatSgrReqInfo As New DataTable
             Dim objTheaterBLL As New TheaterBLL
             Dim content As String = ""
-            Dim ReportFlag As Boolean
-            Dim filename As String = ""
             ' The template is read from the html folder under the site root; a missing file ends
             ' in the Catch below.
             Dim spath As String = Server.MapPath("~") + "/html/"
@@ -51,7 +46,7 @@ Partial Class Theatre_THprint
             ' prints as text.
             content = Server.HtmlDecode(reader.ReadToEnd())
             reader.Close()
-            ReportFlag = HospitalInformationIncReport(content, "")
+            HospitalInformationIncReport(content, "")
 
             content = content.Replace("[PrintDate]", objGenFunction.GetDateString(DateTime.Now, "dd/MM/yyyy hh:mm tt"))
             content = content.Replace("[PatientID]", If(IsDBNull(PT_NO), "", HtmlText(PT_NO)))

@@ -21,20 +21,12 @@ Partial Class Theatre_THprint
         ' the [SurgeryDetails] placeholder of _FileData. Because _FileData is ByRef, the caller's
         ' template text receives the result.
         Try
-            Dim dtList As New DataTable
 
             Dim intIdex As Integer = 0
 
             Dim strsurgery As New StringBuilder
-            Dim dtreqinfo As New DataTable
-            Dim dtITemcount As New DataTable
-            Dim objGenFn As New GenFunction
-            Dim objPatient As New PatientBLL
-            Dim objIP As New InPatientBLL
             Dim dtsurgreqinfo As New DataTable
-            Dim dtSurgeryDetails As New DataTable
             Dim objTheatreBll As New TheaterBLL
-            Dim strLocCode As String = ""
 
             strsurgery.Clear()
             Dim sr() As String = hdnSrSlno.Value.Split(",")

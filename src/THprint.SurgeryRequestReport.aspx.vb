@@ -20,20 +20,16 @@ Partial Class Theatre_THprint
 
     Inherits System.Web.UI.Page
     Private Sub SurgeryRequestPrint()
-        Dim insBLL As Cylaza.Sysatro.CAS.Domain.InsuranceBLL = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL()
         Dim ptBLL As Cylaza.Sysatro.CAS.Domain.PatientBLL = New Cylaza.Sysatro.CAS.Domain.PatientBLL()
-        Dim hllBLL As HospitalBLL = New HospitalBLL()
         Dim ptNoData As System.Data.DataTable = New System.Data.DataTable()
         Dim allText As String = ""
         Dim admDateString As String
-        Dim sjson As String = ""
         Dim doData As System.Data.DataTable = New System.Data.DataTable()
         Dim doBll As DoctorBLL = New DoctorBLL()
         Dim gen As GenFunction = New GenFunction()
         Dim srBLL As SurgeryRequestBLL = New SurgeryRequestBLL()
         Try
             spTitle.InnerText = "SURGERY REQUEST REPORT"
-            Dim vpt_no As String = Request("pt_no")
             Dim path = String.Concat(Server.MapPath("~"), "/html/")
             Dim file As System.IO.FileInfo = New System.IO.FileInfo(path & "SurgeryRequestReport.html")
             Dim sr As StreamReader = file.OpenText()
@@ -99,16 +95,12 @@ Partial Class Theatre_THprint
                 allText = allText.Replace("[UserName]", HtmlText(StrConv(Session("UserName"), VbStrConv.ProperCase, 0)))
 
             End If
-            Dim sw As New IO.StringWriter
-            Dim hw As New HtmlTextWriter(sw)
             Dim sbDiagText As String = ""
             allText = allText.Replace("[InsuranceProvider]", "")
 
             Dim DiagSb As New System.Text.StringBuilder
-            Dim ptBit As Boolean = False
 
 
-            Dim patdata As Boolean = False
 
             If (Not (IsNothing(Request("SrSlno")))) Then
                 If Request("SrSlno").Length > 0 Then
@@ -307,9 +299,7 @@ Partial Class Theatre_THprint
             Dim img As String = ""
             If Not IsNothing(sdr) AndAlso sdr.Count > 0 Then
                 Dim img64() As Byte = CType(sdr(0)("SIG"), Byte())
-                Dim ms As New MemoryStream(img64)
-                Dim imgData As New System.Web.UI.HtmlControls.HtmlImage()
-                Dim bString As String = "data:image/png;base64," + Convert.ToBase64String(ms.ToArray, 0, ms.ToArray().Length)
+                Dim bString As String = "data:image/png;base64," + Convert.ToBase64String(img64)
                 img = img + "<img src='" & bString & "' width='100' /> <br/>"
             End If
             allText = allText.Replace("[Signature]", img.ToString())

@@ -48,19 +48,13 @@ Partial Public Class Theatre_THprint
 #End Region
     Public Sub SurgeryRequestInfo(ByVal slnos As String, ByVal Unirslno As String, Optional ByVal PT_NO As String = "", Optional ByVal IPNO As String = "")
         Try
-            Dim Gender As String, DtPatDetails As New DataTable, LineI As Integer = 0
-            Dim srINData As New DataTable, dtPatDetail As New DataTable
-            Dim dvSRData As New DataTable, dtSRItems As New DataTable
-            Dim sbSurgeryData As New StringBuilder, objTH As New TheaterBLL
-            Dim ISHos As Boolean
+            Dim Gender As String, DtPatDetails As New DataTable
             Dim path As String, str_header As String
             Dim objGenFunction As New GenFunction, objPatient As New PatientBLL, objInpatientBll As New InPatientBLL
-            Dim FollowUpCheck As String
 
             Dim DtPatInfo As DataTable
             Gender = ""
             str_header = ""
-            FollowUpCheck = ""
             path = Server.MapPath("~") & "/html/"
             Dim dirInfo As New IO.FileInfo(path & "THSurgeryReqDetails.htm")
             Dim objStreamReader As StreamReader = dirInfo.OpenText
@@ -68,7 +62,7 @@ Partial Public Class Theatre_THprint
             ' separately.
             str_header = Server.HtmlDecode(objStreamReader.ReadToEnd)
             objStreamReader.Close()
-            ISHos = HospitalInformationIncReport(str_header, "") 'for Hospital Address
+            HospitalInformationIncReport(str_header, "") 'for Hospital Address
             str_header = str_header.Replace("[PrintDate]", objGenFunction.GetDateString(DateTime.Now(), "dd/MM/yyyy hh:mm tt"))
             str_header = str_header.Replace("[PatientID]", Server.HtmlEncode(If(IsDBNull(PT_NO), "", PT_NO)))
 

@@ -50,7 +50,6 @@ Partial Class Theatre_THprint
         Dim fiData As FileInfo
         Dim strPath As String
         Dim templateReader As StreamReader
-        Dim strMessage As String
 
         ' Runs before any branch, so every print type goes through this check first.
         objGenFun.CheckSession()
@@ -70,7 +69,6 @@ Partial Class Theatre_THprint
                 ' or details untouched.
                 If Not IsPostBack Then
                     sHTMLTemplate = ""
-                    strMessage = ""
 
                     ' OpenText throws if the template file is missing from the site's html folder.
                     strPath = Server.MapPath("~") & "/html/"

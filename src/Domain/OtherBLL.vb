@@ -49,17 +49,4 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
     End Class
 
-    Public Class InsuranceBLL
-    End Class
-
-    Public Class OpConsultBLL
-    End Class
-
-End Namespace
-
-Namespace Cylaza.Sysatro.CAS.Core
-
-    Public Class OpConsultDto
-    End Class
-
 End Namespace
