@@ -41,14 +41,12 @@ Partial Class Theatre_THprint
             ' the booking row.
             If dtDetails.Rows.Count > 0 Then
 
-                sb.Clear()
 
                 sb.AppendLine("<h2 style='text-transform:none;font-weight: 600;' class='PrintSubTitle'>Surgeon(s)</h2>")
                 sb.AppendLine("<table style='width: 100%;' cellspacing='0' class='CommonTable'>")
                 ' The Count check must stay ahead of CopyToDataTable, because CopyToDataTable
                 ' throws on an empty row set.
                 If dtDetails.Select("EmpType='SR' and SurgenType='CHEIFSURG'").Count > 0 Then
-                    DtTempAnesth = New DataTable
                     DtTempAnesth = dtDetails.Select("EmpType='SR' and SurgenType='CHEIFSURG'").CopyToDataTable
                     For DocIndex As Integer = 0 To DtTempAnesth.Rows.Count - 1
                         AnesthDocCount = AnesthDocCount + 1
@@ -71,7 +69,6 @@ Partial Class Theatre_THprint
                 ' The order of these blocks sets the print order: chief, assistants, guests, then
                 ' NONE.
                 If dtDetails.Select("EmpType='SR' and SurgenType like '%ASTSURG%'").Count > 0 Then
-                    DtTempAnesth = New DataTable
                     DtTempAnesth = dtDetails.Select("EmpType='SR' and SurgenType like '%ASTSURG%'").CopyToDataTable
                     For DocIndex As Integer = 0 To DtTempAnesth.Rows.Count - 1
                         AnesthDocCount = AnesthDocCount + 1
@@ -90,7 +87,6 @@ Partial Class Theatre_THprint
                 End If
 
                 If dtDetails.Select("EmpType='SR' and SurgenType like '%GUSTSURG%'").Count > 0 Then
-                    DtTempAnesth = New DataTable
                     DtTempAnesth = dtDetails.Select("EmpType='SR' and SurgenType like '%GUSTSURG%'").CopyToDataTable
 
                     For DocIndex As Integer = 0 To DtTempAnesth.Rows.Count - 1
@@ -111,7 +107,6 @@ Partial Class Theatre_THprint
 
                 ' Surgeons typed NONE are listed by name only, with no role in brackets.
                 If dtDetails.Select("EmpType='SR' and SurgenType like '%NONE%'").Count > 0 Then
-                    DtTempAnesth = New DataTable
                     DtTempAnesth = dtDetails.Select("EmpType='SR' and SurgenType like '%NONE%'").CopyToDataTable
                     For DocIndex As Integer = 0 To DtTempAnesth.Rows.Count - 1
                         AnesthDocCount = AnesthDocCount + 1
@@ -142,7 +137,6 @@ Partial Class Theatre_THprint
                 ' Only AN rows whose type contains ANAS or NONE are listed. AN rows with any other
                 ' type are left out.
                 If dtDetails.Select("EmpType='AN' and SurgenType like '%ANAS%'").Count > 0 Then
-                    DtTempAnesth = New DataTable
                     DtTempAnesth = dtDetails.Select("EmpType='AN' and SurgenType like '%ANAS%'").CopyToDataTable
                     For DocIndex As Integer = 0 To DtTempAnesth.Rows.Count - 1
                         AnesthDocCount = AnesthDocCount + 1
@@ -159,7 +153,6 @@ Partial Class Theatre_THprint
                     Next
                 End If
                 If dtDetails.Select("EmpType='AN' and SurgenType like '%NONE%'").Count > 0 Then
-                    DtTempAnesth = New DataTable
                     DtTempAnesth = dtDetails.Select("EmpType='AN' and SurgenType like '%NONE%'").CopyToDataTable
                     For DocIndex As Integer = 0 To DtTempAnesth.Rows.Count - 1
                         AnesthDocCount = AnesthDocCount + 1
@@ -186,7 +179,6 @@ Partial Class Theatre_THprint
                 ' Nurse rows are taken whatever their SurgenType, and their name comes from
                 ' NurseName rather than SurgenName.
                 If dtDetails.Select("EmpType='SN'").Count > 0 Then
-                    DtTempAnesth = New DataTable
                     DtTempAnesth = dtDetails.Select("EmpType='SN'").CopyToDataTable
 
                     For DocIndex As Integer = 0 To DtTempAnesth.Rows.Count - 1
@@ -216,7 +208,6 @@ Partial Class Theatre_THprint
                 sb.AppendLine("<h2 style='text-transform:none;font-weight: 600;' class='PrintSubTitle'>Circulating Nurse(s)</h2>")
                 sb.AppendLine("<table style='width: 100%;' cellspacing='0' class='CommonTable'>")
                 If dtDetails.Select("EmpType='CN'").Count > 0 Then
-                    DtTempAnesth = New DataTable
                     DtTempAnesth = dtDetails.Select("EmpType='CN'").CopyToDataTable
 
                     For DocIndex As Integer = 0 To DtTempAnesth.Rows.Count - 1
@@ -246,7 +237,6 @@ Partial Class Theatre_THprint
                 ' EquipmentCode, whatever its EmpType. The same row can therefore also appear in a
                 ' staff section.
                 If dtDetails.Select("EmpType='EQ' or (EquipmentCode IS NOT NULL)").Count > 0 Then
-                    DtTempAnesth = New DataTable
                     DtTempAnesth = dtDetails.Select("EmpType='EQ' or (EquipmentCode IS NOT NULL)").CopyToDataTable
 
                     For DocIndex As Integer = 0 To DtTempAnesth.Rows.Count - 1

@@ -149,7 +149,6 @@ Partial Class Theatre_THprint
                             ' CopyToDataTable throws on an empty row set. Any group added here
                             ' needs the same count check first.
                             If dtAnaestAndSurgens.Select("EmpType='SR' and SurgenType='CHEIFSURG' AND TB_SLNO ='" + dr1("TbSlno") + "'").Count > 0 Then
-                                dtSurgen = New DataTable()
                                 dtSurgen = dtAnaestAndSurgens.Select("EmpType='SR' and SurgenType='CHEIFSURG' AND TB_SLNO ='" + dr1("TbSlno") + "'").CopyToDataTable()
 
                                 For ctr = 0 To dtSurgen.Rows.Count - 1
@@ -171,7 +170,6 @@ Partial Class Theatre_THprint
                             ' LIKE with wildcards matches any SurgenType that contains ASTSURG,
                             ' not only an exact value.
                             If dtAnaestAndSurgens.Select("EmpType='SR' and SurgenType like '%ASTSURG%' AND TB_SLNO ='" + dr1("TbSlno") + "'").Count > 0 Then
-                                dtSurgen = New DataTable()
                                 dtSurgen = dtAnaestAndSurgens.Select("EmpType='SR' and SurgenType like '%ASTSURG%' AND TB_SLNO ='" + dr1("TbSlno") + "'").CopyToDataTable()
 
                                 For ctr = 0 To dtSurgen.Rows.Count - 1
@@ -191,7 +189,6 @@ Partial Class Theatre_THprint
                             End If
 
                             If dtAnaestAndSurgens.Select("EmpType='SR' and SurgenType like '%GUSTSURG%' AND TB_SLNO ='" + dr1("TbSlno") + "'").Count > 0 Then
-                                dtSurgen = New DataTable()
                                 dtSurgen = dtAnaestAndSurgens.Select("EmpType='SR' and SurgenType like '%GUSTSURG%' AND TB_SLNO ='" + dr1("TbSlno") + "'").CopyToDataTable()
 
 
@@ -214,7 +211,6 @@ Partial Class Theatre_THprint
                             ' Surgeons typed NONE are listed by name only, with no type in
                             ' brackets.
                             If dtAnaestAndSurgens.Select("EmpType='SR' and SurgenType like '%NONE%' AND TB_SLNO ='" + dr1("TbSlno") + "'").Count > 0 Then
-                                dtSurgen = New DataTable()
                                 dtSurgen = dtAnaestAndSurgens.Select("EmpType='SR' and SurgenType like '%NONE%' AND TB_SLNO ='" + dr1("TbSlno") + "'").CopyToDataTable()
 
                                 For ctr = 0 To dtSurgen.Rows.Count - 1
@@ -240,7 +236,6 @@ Partial Class Theatre_THprint
                             cnt = 0
 
                             If dtAnaestAndSurgens.Select("EmpType='AN' and SurgenType like '%ANAS%' AND TB_SLNO ='" + dr1("TbSlno") + "'").Count > 0 Then
-                                dtSurgen = New DataTable()
                                 dtSurgen = dtAnaestAndSurgens.Select("EmpType='AN' and SurgenType like '%ANAS%' AND TB_SLNO ='" + dr1("TbSlno") + "'").CopyToDataTable()
                                 cnt = 0
                                 For ctr = 0 To dtSurgen.Rows.Count - 1
@@ -260,7 +255,6 @@ Partial Class Theatre_THprint
                                 Next
                             End If
                             If dtAnaestAndSurgens.Select("EmpType='AN' and SurgenType like '%NONE%' AND TB_SLNO ='" + dr1("TbSlno") + "'").Count > 0 Then
-                                dtSurgen = New DataTable()
                                 dtSurgen = dtAnaestAndSurgens.Select("EmpType='AN' and SurgenType like '%NONE%' AND TB_SLNO ='" + dr1("TbSlno") + "'").CopyToDataTable()
 
                                 For ctr = 0 To dtSurgen.Rows.Count - 1
@@ -286,7 +280,6 @@ Partial Class Theatre_THprint
                             cnt = 0
 
                             If dtAnaestAndSurgens.Select("EmpType='SN' AND TB_SLNO ='" + dr1("TbSlno") + "'").Count > 0 Then
-                                dtSurgen = New DataTable()
                                 dtSurgen = dtAnaestAndSurgens.Select("EmpType='SN' AND TB_SLNO ='" + dr1("TbSlno") + "'").CopyToDataTable()
                                 cnt = 0
                                 For ctr = 0 To dtSurgen.Rows.Count - 1
@@ -305,7 +298,6 @@ Partial Class Theatre_THprint
                             End If
 
                             If dtAnaestAndSurgens.Select("EmpType='CN' AND TB_SLNO ='" + dr1("TbSlno") + "'").Count > 0 Then
-                                dtSurgen = New DataTable()
                                 dtSurgen = dtAnaestAndSurgens.Select("EmpType='CN' AND TB_SLNO ='" + dr1("TbSlno") + "'").CopyToDataTable()
 
                                 For ctr = 0 To dtSurgen.Rows.Count - 1
@@ -321,7 +313,6 @@ Partial Class Theatre_THprint
                             End If
 
                             If dtAnaestAndSurgens.Select("EmpType='OT' AND TB_SLNO ='" + dr1("TbSlno") + "'").Count > 0 Then
-                                dtSurgen = New DataTable()
                                 dtSurgen = dtAnaestAndSurgens.Select("EmpType='OT' AND TB_SLNO ='" + dr1("TbSlno") + "'").CopyToDataTable()
 
                                 For ctr = 0 To dtSurgen.Rows.Count - 1
@@ -347,7 +338,6 @@ Partial Class Theatre_THprint
                             ' A row counts as equipment if it is typed EQ or carries an
                             ' EquipmentCode, whatever its EmpType.
                             If dtAnaestAndSurgens.Select("(EmpType='EQ' or (EquipmentCode IS NOT NULL)) AND TB_SLNO ='" + dr1("TbSlno") + "'").Count > 0 Then
-                                dtSurgen = New DataTable()
                                 dtSurgen = dtAnaestAndSurgens.Select("(EmpType='EQ' or (EquipmentCode IS NOT NULL))  AND TB_SLNO ='" + dr1("TbSlno") + "'").CopyToDataTable()
                                 cnt = 0
                                 For ctr = 0 To dtSurgen.Rows.Count - 1
@@ -372,7 +362,6 @@ Partial Class Theatre_THprint
                             ' Diagnoses are taken from every row of the booking, whatever the
                             ' EmpType. Only rows with ICC_DESC are printed.
                             If dtAnaestAndSurgens.Select(" TB_SLNO ='" + dr1("TbSlno") + "'").Count > 0 Then
-                                dtSurgen = New DataTable()
                                 dtSurgen = dtAnaestAndSurgens.Select(" TB_SLNO ='" + dr1("TbSlno") + "'").CopyToDataTable()
                                 cnt = 0
                                 For ctr = 0 To dtSurgen.Rows.Count - 1

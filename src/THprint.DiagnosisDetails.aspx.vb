@@ -31,8 +31,6 @@ Partial Class Theatre_THprint
             DiagnosisDet = New TheaterBLL().GetDiagnosisByTbSlno(Trim(TBslno))
 
             If DiagnosisDet.Rows.Count > 0 Then
-                StrBuilderDiagnosis.Clear()
-                StrBuilderDiagnosis = New StringBuilder
                 StrBuilderDiagnosis.AppendLine("<h2 style='text-transform:none;font-weight: 600;' class='PrintSubTitle'>Diagnosis</h2>")
                 StrBuilderDiagnosis.AppendLine("<table style='width: 100%;' cellspacing='0' class='CommonTable'>")
                 StrBuilderDiagnosis.AppendLine("<tr>")

@@ -36,7 +36,6 @@ Partial Class Theatre_THprint
                 ' The heading is filled only when staff rows exist; the else branch below blanks
                 ' it.
                 _FileData = _FileData.Replace("[SurgeryHead]", "Surgery")
-                PostSurgeryAnaestAndSurgensStringbuild.Clear()
 
                 PostSurgeryAnaestAndSurgensStringbuild.AppendLine("<h2 style='text-transform:none;font-weight: 600;' class='PrintSubTitle'>Surgeon(s)</h2>")
                 PostSurgeryAnaestAndSurgensStringbuild.AppendLine("<table style='width: 100%;' cellspacing='0' class='CommonTable'>")

@@ -34,7 +34,6 @@ Partial Class Theatre_THprint
             ' Only the first booking row is read. If no booking matches, the placeholder is
             ' removed so no marker text is printed.
             If (_tableT.Rows.Count > 0) Then
-                sbDetails.Clear()
                 sbDetails.AppendLine("<table style='width: 100%;margin-top: -14px;' cellspacing='0' class='CommonTable'>")
                 sbDetails.AppendLine("<tr>")
                 sbDetails.AppendLine("<td style='border-top: 0px solid #e5e5e5;'>")
@@ -340,12 +339,10 @@ Partial Class Theatre_THprint
             End If
             ' _tableT and sbDetails are reused for the time path. The time path is loaded whether
             ' or not a booking row was found above.
-            _tableT = New DataTable()
             sbDetails = New StringBuilder()
             _tableT = New TheaterBLL().LoadTimePath(Trim(TBslno))
             ' _Count records how many stages were printed. The header rows alone do not count.
             Dim _Count As Integer = 0
-            sbDetails = New StringBuilder()
             sbDetails.AppendLine("<h2 style='text-transform:none;font-weight: 600;' class='PrintSubTitle'>Time Path</h2>")
             sbDetails.AppendLine("<table style='width: 60%;' cellspacing='0' class='CommonTable'>")
             sbDetails.AppendLine("<tr>")

@@ -126,7 +126,6 @@ Partial Class Theatre_THprint
             ' repeats the request fields.
             dtPatSgrReqInfo = objTheaterBLL.GetSurgerRequestDetails(slnos)
             If dtPatSgrReqInfo.Rows.Count > 0 Then
-                strBuilder.Clear()
                 ' The outer table has six cells per row: label, value, spacer, label, value,
                 ' spacer. The colspan='5' and colspan='6' rows below depend on that count.
                 strBuilder.AppendLine("<table style='width: 100%;margin-top: -14px;' cellspacing='0' class='CommonTable'>")
@@ -563,7 +562,6 @@ Partial Class Theatre_THprint
                     ' empty row set. The chief surgeon must match CHEIFSURG exactly, while the
                     ' later groups match by LIKE containment.
                     If dtPatSgrReqInfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE='CHEIFSURG'").Count > 0 Then
-                        dtSurgenSrno = New DataTable
                         dtSurgenSrno = dtPatSgrReqInfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE='CHEIFSURG'").CopyToDataTable()
                         Dim i As Integer = 0
                         Dim strsurg As String
@@ -592,7 +590,6 @@ Partial Class Theatre_THprint
                     End If
 
                     If dtPatSgrReqInfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE like '%ASTSURG%'").Count > 0 Then
-                        dtSurgenSrno = New DataTable
                         dtSurgenSrno = dtPatSgrReqInfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE like '%ASTSURG%'").CopyToDataTable()
                         Dim i As Integer = 0
                         Dim strsurg As String
@@ -613,7 +610,6 @@ Partial Class Theatre_THprint
 
                     End If
                     If dtPatSgrReqInfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE like '%GUSTSURG%'").Count > 0 Then
-                        dtSurgenSrno = New DataTable
                         dtSurgenSrno = dtPatSgrReqInfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE like '%GUSTSURG%'").CopyToDataTable()
                         Dim i As Integer = 0
                         Dim strsurg As String
@@ -640,7 +636,6 @@ Partial Class Theatre_THprint
                     ' Surgeons of type NONE print only the number and name, with no type in
                     ' brackets.
                     If dtPatSgrReqInfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE like '%NONE%'").Count > 0 Then
-                        dtSurgenSrno = New DataTable
                         dtSurgenSrno = dtPatSgrReqInfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE like '%NONE%'").CopyToDataTable()
                         Dim i As Integer = 0
                         Dim strsurg As String
@@ -678,7 +673,6 @@ Partial Class Theatre_THprint
 
 
                     If dtPatSgrReqInfo.Select("SRC_TYPE='Anaesthesiologist' and SRC_RESOURCETYPE like '%ANAS%'").Count > 0 Then
-                        dtSurgenSrno = New DataTable
                         dtSurgenSrno = dtPatSgrReqInfo.Select("SRC_TYPE='Anaesthesiologist' and SRC_RESOURCETYPE like '%ANAS%'").CopyToDataTable()
                         Dim i As Integer = 0
                         For i = 0 To dtSurgenSrno.Rows.Count - 1
@@ -700,7 +694,6 @@ Partial Class Theatre_THprint
                     End If
 
                     If dtPatSgrReqInfo.Select("SRC_TYPE='Anaesthesiologist' and SRC_RESOURCETYPE like '%NONE%'").Count > 0 Then
-                        dtSurgenSrno = New DataTable
                         dtSurgenSrno = dtPatSgrReqInfo.Select("SRC_TYPE='Anaesthesiologist' and SRC_RESOURCETYPE like '%NONE%'").CopyToDataTable()
                         Dim i As Integer = 0
                         For i = 0 To dtSurgenSrno.Rows.Count - 1

@@ -28,7 +28,6 @@ Partial Class Theatre_THprint
             Dim dtsurgreqinfo As New DataTable
             Dim objTheatreBll As New TheaterBLL
 
-            strsurgery.Clear()
             Dim sr() As String = hdnSrSlno.Value.Split(",")
 
             Dim SCount As Integer = 0
@@ -534,7 +533,6 @@ Partial Class Theatre_THprint
                         ' anaesthetists. The order the rows arrive in does not change this.
                         If dtsurgreqinfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE='CHEIFSURG'").Count > 0 Then
 
-                            dtsrgType = New DataTable
                             dtsrgType = dtsurgreqinfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE='CHEIFSURG'").CopyToDataTable()
                             Dim LoopY As Integer
 
@@ -574,7 +572,6 @@ Partial Class Theatre_THprint
                         ' under each matching group.
                         If dtsurgreqinfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE like '%ASTSURG%'").Count > 0 Then
 
-                            dtsrgType = New DataTable
                             dtsrgType = dtsurgreqinfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE like '%ASTSURG%'").CopyToDataTable()
                             Dim LoopY As Integer
 
@@ -601,7 +598,6 @@ Partial Class Theatre_THprint
 
                         If dtsurgreqinfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE like '%GUSTSURG%'").Count > 0 Then
 
-                            dtsrgType = New DataTable
                             dtsrgType = dtsurgreqinfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE like '%GUSTSURG%'").CopyToDataTable()
                             Dim LoopY As Integer
 
@@ -630,7 +626,6 @@ Partial Class Theatre_THprint
 
                         If dtsurgreqinfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE like '%NONE%'").Count > 0 Then
 
-                            dtsrgType = New DataTable
                             dtsrgType = dtsurgreqinfo.Select("SRC_TYPE='Surgeon' and SRC_RESOURCETYPE like '%NONE%'").CopyToDataTable()
                             Dim LoopY As Integer
 
@@ -667,7 +662,6 @@ Partial Class Theatre_THprint
                         strsurgery.AppendLine("<table style='width: 100%;' cellspacing='0' class='CommonTable'>")
                         If dtsurgreqinfo.Select("SRC_TYPE='Anaesthesiologist' and SRC_RESOURCETYPE like '%ANAS%'").Count > 0 Then
 
-                            dtsrgType = New DataTable
                             dtsrgType = dtsurgreqinfo.Select("SRC_TYPE='Anaesthesiologist' and SRC_RESOURCETYPE like '%ANAS%'").CopyToDataTable()
                             Dim LoopY As Integer
                             For LoopY = 0 To dtsrgType.Rows.Count - 1
@@ -692,7 +686,6 @@ Partial Class Theatre_THprint
 
                         If dtsurgreqinfo.Select("SRC_TYPE='Anaesthesiologist' and SRC_RESOURCETYPE like '%NONE%'").Count > 0 Then
 
-                            dtsrgType = New DataTable
                             dtsrgType = dtsurgreqinfo.Select("SRC_TYPE='Anaesthesiologist' and SRC_RESOURCETYPE like '%NONE%'").CopyToDataTable()
                             Dim LoopY As Integer
                             For LoopY = 0 To dtsrgType.Rows.Count - 1

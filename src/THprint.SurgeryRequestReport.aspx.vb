@@ -115,7 +115,6 @@ Partial Class Theatre_THprint
             Dim allergData As AllergiesBLL = New AllergiesBLL()
             Dim drSympt As System.Data.DataTable = New System.Data.DataTable
             DiagSb.Clear()
-            DiagSb.Append("")
             ptNoData = allergData.RetrieveAsDt(Request("PT_NO"), 50, "D")
             drSympt = allergData.RetrieveAsDt(Request("PT_NO"), 50, "X")
             If (ptNoData.Rows.Count > 0) Then
