@@ -156,10 +156,10 @@ Partial Class Theatre_THprint
                                     sb.AppendLine("<tr>")
                                     sb.AppendLine("<td  style='border:none !important;vertical-align:top;width:20%;white-space normal;word-break:break-all;'>")
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("SurgenName")) Then
-                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(CType(dtSurgen.Rows(ctr).Item("SurgenName"), String), VbStrConv.ProperCase)))
+                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(dtSurgen.Rows(ctr).Item("SurgenName"), VbStrConv.ProperCase)))
                                     End If
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("SurgenType")) Then
-                                        sb.AppendLine("(" & HtmlText(StrConv(GetTypeDescription(CType(dtSurgen.Rows(ctr).Item("SurgenType"), String)), VbStrConv.ProperCase)) & ")")
+                                        sb.AppendLine("(" & HtmlText(StrConv(GetTypeDescription(dtSurgen.Rows(ctr).Item("SurgenType")), VbStrConv.ProperCase)) & ")")
                                     End If
 
                                     sb.AppendLine("</td>")
@@ -177,10 +177,10 @@ Partial Class Theatre_THprint
                                     sb.AppendLine("<tr>")
                                     sb.AppendLine("<td  style='border:none !important;vertical-align:top;width:20%;white-space normal;word-break:break-all;'>")
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("SurgenName")) Then
-                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(CType(dtSurgen.Rows(ctr).Item("SurgenName"), String), VbStrConv.ProperCase)))
+                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(dtSurgen.Rows(ctr).Item("SurgenName"), VbStrConv.ProperCase)))
                                     End If
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("SurgenType")) Then
-                                        sb.AppendLine("(" & HtmlText(StrConv(GetTypeDescription(CType(dtSurgen.Rows(ctr).Item("SurgenType"), String)), VbStrConv.ProperCase)) & ")")
+                                        sb.AppendLine("(" & HtmlText(StrConv(GetTypeDescription(dtSurgen.Rows(ctr).Item("SurgenType")), VbStrConv.ProperCase)) & ")")
                                     End If
 
                                     sb.AppendLine("</td>")
@@ -197,10 +197,10 @@ Partial Class Theatre_THprint
                                     sb.AppendLine("<tr>")
                                     sb.AppendLine("<td  style='border:none !important;vertical-align:top;width:20%;white-space normal;word-break:break-all;'>")
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("SurgenName")) Then
-                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(CType(dtSurgen.Rows(ctr).Item("SurgenName"), String), VbStrConv.ProperCase)))
+                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(dtSurgen.Rows(ctr).Item("SurgenName"), VbStrConv.ProperCase)))
                                     End If
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("SurgenType")) Then
-                                        sb.AppendLine("(" & HtmlText(StrConv(GetTypeDescription(CType(dtSurgen.Rows(ctr).Item("SurgenType"), String)), VbStrConv.ProperCase)) & ")")
+                                        sb.AppendLine("(" & HtmlText(StrConv(GetTypeDescription(dtSurgen.Rows(ctr).Item("SurgenType")), VbStrConv.ProperCase)) & ")")
                                     End If
 
                                     sb.AppendLine("</td>")
@@ -218,7 +218,7 @@ Partial Class Theatre_THprint
                                     sb.AppendLine("<tr>")
                                     sb.AppendLine("<td  style='border:none !important;vertical-align:top;width:20%;white-space normal;word-break:break-all;' >")
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("SurgenName")) Then
-                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(CType(dtSurgen.Rows(ctr).Item("SurgenName"), String), VbStrConv.ProperCase)))
+                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(dtSurgen.Rows(ctr).Item("SurgenName"), VbStrConv.ProperCase)))
                                     End If
 
                                     sb.AppendLine("</td>")
@@ -243,10 +243,10 @@ Partial Class Theatre_THprint
                                     sb.AppendLine("<tr>")
                                     sb.AppendLine("<td  style='border:none !important;vertical-align:top;width:20%;white-space normal;word-break:break-all;'>")
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("SurgenName")) Then
-                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(CType(dtSurgen.Rows(ctr).Item("SurgenName"), String), VbStrConv.ProperCase)))
+                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(dtSurgen.Rows(ctr).Item("SurgenName"), VbStrConv.ProperCase)))
                                     End If
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("SurgenType")) Then
-                                        sb.AppendLine("(" & HtmlText(StrConv(GetTypeDescription(CType(dtSurgen.Rows(ctr).Item("SurgenType"), String)), VbStrConv.ProperCase)) & ")")
+                                        sb.AppendLine("(" & HtmlText(StrConv(GetTypeDescription(dtSurgen.Rows(ctr).Item("SurgenType")), VbStrConv.ProperCase)) & ")")
                                     End If
 
 
@@ -262,7 +262,7 @@ Partial Class Theatre_THprint
                                     sb.AppendLine("<tr>")
                                     sb.AppendLine("<td  style='border:none !important;vertical-align:top;width:20%;white-space normal;word-break:break-all;'>")
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("SurgenName")) Then
-                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(CType(dtSurgen.Rows(ctr).Item("SurgenName"), String), VbStrConv.ProperCase)))
+                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(dtSurgen.Rows(ctr).Item("SurgenName"), VbStrConv.ProperCase)))
                                     End If
 
                                     sb.AppendLine("</td>")
@@ -290,7 +290,7 @@ Partial Class Theatre_THprint
                                         ' The role label is joined before ProperCase, so the label
                                         ' is re-cased along with the name. For other staff the
                                         ' label is added after casing.
-                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(CType(dtSurgen.Rows(ctr).Item("NurseName") & " (Scrub Nurse)", String), VbStrConv.ProperCase)))
+                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(dtSurgen.Rows(ctr).Item("NurseName") & " (Scrub Nurse)", VbStrConv.ProperCase)))
                                     End If
                                     sb.AppendLine("</td>")
                                     sb.AppendLine("</tr>")
@@ -305,7 +305,7 @@ Partial Class Theatre_THprint
                                     sb.AppendLine("<tr>")
                                     sb.AppendLine("<td  style='border:none !important;vertical-align:top;width:20%;white-space normal;word-break:break-all;'>")
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("NurseName")) Then
-                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(CType(dtSurgen.Rows(ctr).Item("NurseName") & " (Circulating Nurse)", String), VbStrConv.ProperCase)))
+                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(dtSurgen.Rows(ctr).Item("NurseName") & " (Circulating Nurse)", VbStrConv.ProperCase)))
                                     End If
                                     sb.AppendLine("</td>")
                                     sb.AppendLine("</tr>")
@@ -320,7 +320,7 @@ Partial Class Theatre_THprint
                                     sb.AppendLine("<tr>")
                                     sb.AppendLine("<td  style='border:none !important;vertical-align:top;width:20%;white-space normal;word-break:break-all;'>")
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("OtherStaff")) Then
-                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(CType(dtSurgen.Rows(ctr).Item("OtherStaff"), String), VbStrConv.ProperCase)) & " (Other Staff)")
+                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(dtSurgen.Rows(ctr).Item("OtherStaff"), VbStrConv.ProperCase)) & " (Other Staff)")
                                     End If
                                     sb.AppendLine("</td>")
                                     sb.AppendLine("</tr>")
@@ -345,7 +345,7 @@ Partial Class Theatre_THprint
                                     If Not IsDBNull(dtSurgen.Rows(ctr).Item("EQUIPMENTNAME")) Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td  style='border:none !important;vertical-align:top;width:20%;white-space normal;word-break:break-all;'>")
-                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(CType(dtSurgen.Rows(ctr).Item("EQUIPMENTNAME"), String), VbStrConv.ProperCase)))
+                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(dtSurgen.Rows(ctr).Item("EQUIPMENTNAME"), VbStrConv.ProperCase)))
                                         sb.AppendLine("</td>")
                                         sb.AppendLine("</tr>")
                                     End If
@@ -372,8 +372,8 @@ Partial Class Theatre_THprint
                                         ' The level and type are appended only when present. A
                                         ' description X with level Y and no type prints as "X -
                                         ' Y". The whole line is encoded in one call.
-                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(CType(dtSurgen.Rows(ctr).Item("ICC_DESC"), String), VbStrConv.ProperCase) & If(IsDBNull(dtSurgen.Rows(ctr).Item("DIAGLEVEL")), "", " - " & StrConv(CType(dtSurgen.Rows(ctr).Item("DIAGLEVEL"), String), VbStrConv.ProperCase)) & _
-                                                        If(IsDBNull(dtSurgen.Rows(ctr).Item("DIAGTYPE")), "", " - " & StrConv(CType(dtSurgen.Rows(ctr).Item("DIAGTYPE"), String), VbStrConv.ProperCase))))
+                                        sb.AppendLine(cnt.ToString() & ". " & HtmlText(StrConv(dtSurgen.Rows(ctr).Item("ICC_DESC"), VbStrConv.ProperCase) & If(IsDBNull(dtSurgen.Rows(ctr).Item("DIAGLEVEL")), "", " - " & StrConv(dtSurgen.Rows(ctr).Item("DIAGLEVEL"), VbStrConv.ProperCase)) & _
+                                                        If(IsDBNull(dtSurgen.Rows(ctr).Item("DIAGTYPE")), "", " - " & StrConv(dtSurgen.Rows(ctr).Item("DIAGTYPE"), VbStrConv.ProperCase))))
                                         sb.AppendLine("</td>")
                                         sb.AppendLine("</tr>")
                                     End If

@@ -65,20 +65,20 @@ Partial Class Theatre_THprint
                     If Not IsDBNull(DiagnosisDet.Rows(i).Item("IC_CODE")) Then
                         ' ProperCase capitalises the first letter of each word and lowercases the
                         ' rest, for example "ACUTE APPENDICITIS" becomes "Acute Appendicitis".
-                        StrBuilderDiagnosis.AppendLine(StrConv(CStr(DiagnosisDet.Rows(i).Item("IC_CODE")), VbStrConv.ProperCase))
+                        StrBuilderDiagnosis.AppendLine(StrConv(DiagnosisDet.Rows(i).Item("IC_CODE"), VbStrConv.ProperCase))
                     End If
                     StrBuilderDiagnosis.AppendLine("</td><td>")
                     If Not IsDBNull(DiagnosisDet.Rows(i).Item("ICC_DESC")) Then
-                        StrBuilderDiagnosis.AppendLine(StrConv(CStr(DiagnosisDet.Rows(i).Item("ICC_DESC")), VbStrConv.ProperCase))
+                        StrBuilderDiagnosis.AppendLine(StrConv(DiagnosisDet.Rows(i).Item("ICC_DESC"), VbStrConv.ProperCase))
                     End If
                     StrBuilderDiagnosis.AppendLine("</td><td>")
 
                     If Not IsDBNull(DiagnosisDet.Rows(i).Item("DIAGLEVEL")) Then
-                        StrBuilderDiagnosis.AppendLine(StrConv(CStr(DiagnosisDet.Rows(i).Item("DIAGLEVEL")), VbStrConv.ProperCase))
+                        StrBuilderDiagnosis.AppendLine(StrConv(DiagnosisDet.Rows(i).Item("DIAGLEVEL"), VbStrConv.ProperCase))
                     End If
                     StrBuilderDiagnosis.AppendLine("</td><td>")
                     If Not IsDBNull(DiagnosisDet.Rows(i).Item("DIAGTYPE")) Then
-                        StrBuilderDiagnosis.AppendLine(StrConv(CStr(DiagnosisDet.Rows(i).Item("DIAGTYPE")), VbStrConv.ProperCase))
+                        StrBuilderDiagnosis.AppendLine(StrConv(DiagnosisDet.Rows(i).Item("DIAGTYPE"), VbStrConv.ProperCase))
                     End If
 
                     StrBuilderDiagnosis.AppendLine("</td>")

@@ -39,7 +39,7 @@ Partial Class Theatre_THprint
             If (Request("DoCode").Length > 0) Then doData = doBll.GetDatatable("A.DO_CODE = '" + Request("DoCode").Replace("'", "''") + "'", "", "", "")
             If (ptNoData.Rows.Count > 0) Then
                 HospitalInformationIncReport(allText, "")
-                allText = allText.Replace("[PatientID]", HtmlText(CStr(ptNoData.Rows(0).Item("PT_NO"))))
+                allText = allText.Replace("[PatientID]", HtmlText(ptNoData.Rows(0).Item("PT_NO")))
                 allText = allText.Replace("[PatientName]", HtmlText(StrConv(ptNoData.Rows(0).Item("PTC_TITLE").ToString().Replace(".", "") + ". " & ptNoData.Rows(0).Item("PTC_PTNAME"), VbStrConv.ProperCase, 0)))
                 If Not IsDBNull(ptNoData.Rows(0).Item("PTC_LOADD1")) And Not IsDBNull(ptNoData.Rows(0).Item("PTC_LOADD2")) Then
                     allText = allText.Replace("[Address1]", HtmlText(ptNoData.Rows(0).Item("PTC_LOADD1").ToString() + "," + ptNoData.Rows(0).Item("PTC_LOADD2").ToString()))
@@ -53,7 +53,7 @@ Partial Class Theatre_THprint
                 End If
                 allText = allText.Replace("[Sex]", GetGender(ptNoData.Rows(0).Item("PTC_SEX")))
                 If Not IsDBNull(ptNoData.Rows(0).Item("PtAge")) Then
-                    allText = allText.Replace("[Age]", HtmlText(CStr(ptNoData.Rows(0).Item("PtAge"))))
+                    allText = allText.Replace("[Age]", HtmlText(ptNoData.Rows(0).Item("PtAge")))
                 Else
                     allText = allText.Replace("[Age]", "")
                 End If
@@ -63,7 +63,7 @@ Partial Class Theatre_THprint
                     allText = allText.Replace("[DOB]", CDate(ptNoData.Rows(0).Item("PTD_DOB")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
                 End If
                 allText = allText.Replace("[Home]", HtmlText(ptNoData.Rows(0).Item("PTC_LOPHONE").ToString()))
-                allText = allText.Replace("[Work]", HtmlText(CStr(ptNoData.Rows(0).Item("PT_NO"))))
+                allText = allText.Replace("[Work]", HtmlText(ptNoData.Rows(0).Item("PT_NO")))
                 allText = allText.Replace("[Email]", HtmlText(ptNoData.Rows(0).Item("PTC_EMAIL").ToString()))
                 allText = allText.Replace("[Mobile]", HtmlText(ptNoData.Rows(0).Item("PTC_MOBILE").ToString()))
 
@@ -168,7 +168,7 @@ Partial Class Theatre_THprint
                 allText = allText.Replace("[PrimProcSite]", HtmlText(areq.Rows(0).Item("SRC_SITE")))
                 allText = allText.Replace("[PrimProcSide]", HtmlText(areq.Rows(0).Item("SRC_SIDE")))
                 allText = allText.Replace("[SigMEdProb]", HtmlText(areq.Rows(0).Item("SRC_SIGMEDICALPROB")))
-                allText = allText.Replace("[PatientPossition]", HtmlText(CStr(If(Not IsDBNull(areq.Rows(0).Item("SSC_DESC")), areq.Rows(0).Item("SSC_DESC"), ""))))
+                allText = allText.Replace("[PatientPossition]", HtmlText(If(Not IsDBNull(areq.Rows(0).Item("SSC_DESC")), areq.Rows(0).Item("SSC_DESC"), "")))
                 allText = allText.Replace("[PreOperativeInstruct]", HtmlText(areq.Rows(0).Item("PreOperativeInstruct").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />"))
                 Dim drEquipment As System.Data.DataTable = New TheaterBLL().GetEquipmentAssignmentsBySrNo(Session("HoCode"), Request("SrSlno"))
                 If drEquipment.Rows.Count > 0 Then
@@ -184,7 +184,7 @@ Partial Class Theatre_THprint
                 End If
 
                 allText = allText.Replace("[SpecialRequirement]", HtmlText(areq.Rows(0).Item("SRC_REMARKS")))
-                allText = allText.Replace("[OtherDiagnosis]", HtmlText(CStr(areq.Rows(0).Item("OtherDiagnosis") & "")))
+                allText = allText.Replace("[OtherDiagnosis]", HtmlText(areq.Rows(0).Item("OtherDiagnosis") & ""))
 
                 Dim AdmittingCateory As String = ""
                 Select Case areq.Rows(0).Item("SRC_PRIORITY")
@@ -214,7 +214,7 @@ Partial Class Theatre_THprint
                 End Select
 
             End If
-            allText = allText.Replace("[Accomodation]", Accomodation.ToString())
+            allText = allText.Replace("[Accomodation]", Accomodation)
             If areq.Rows.Count > 0 Then
                 sbDiagText = sbDiagText + gen.GetDateString(areq.Rows(0).Item("ReqDate"), "dd/MM/yyyy hh:mm:ss tt")
             End If
@@ -301,7 +301,7 @@ Partial Class Theatre_THprint
                 Dim bString As String = "data:image/png;base64," + Convert.ToBase64String(img64)
                 img = img + "<img src='" & bString & "' width='100' /> <br/>"
             End If
-            allText = allText.Replace("[Signature]", img.ToString())
+            allText = allText.Replace("[Signature]", img)
             PrintAreaDiv.InnerHtml = allText
         Catch ex As Exception
             Dim gencatch As GenFunction = New GenFunction()
