@@ -246,7 +246,7 @@ Partial Class Theatre_THprint
     ''' </summary>
     Public Sub FillPatientInfo(ByRef _FileData As String, ByVal PatientNo As String)
         Try
-            Dim PatientAddresstr As New StringBuilder
+            Dim sbRemarks As New StringBuilder
             Dim dtpatinfo As New DataTable
 
             Dim StrMode As String = ""
@@ -399,24 +399,23 @@ Partial Class Theatre_THprint
                 ' The remarks block is built only when the booking has surgery entry rows, and
                 ' only the first row's remarks are shown.
                 If Not IsNothing(surgerDT) And surgerDT.Rows.Count > 0 Then
-                    PatientAddresstr = New StringBuilder
-                    PatientAddresstr.AppendLine("<h2 style='text-transform:none;font-weight: 600;' class='PrintSubTitle'>Remarks</h2>")
-                    PatientAddresstr.AppendLine("<table style='width: 100%;' cellspacing='0' class='CommonTable'>")
+                    sbRemarks.AppendLine("<h2 style='text-transform:none;font-weight: 600;' class='PrintSubTitle'>Remarks</h2>")
+                    sbRemarks.AppendLine("<table style='width: 100%;' cellspacing='0' class='CommonTable'>")
 
-                    PatientAddresstr.AppendLine("<tr>")
-                    PatientAddresstr.AppendLine("<td  style='border:none !important;' colspan='6'>")
+                    sbRemarks.AppendLine("<tr>")
+                    sbRemarks.AppendLine("<td  style='border:none !important;' colspan='6'>")
                     If Not IsDBNull(surgerDT.Rows(0)("PSC_REMARKS")) Then
 
                         ' Proper-casing runs before encoding, as for the name above.
-                        PatientAddresstr.AppendLine(HttpUtility.HtmlEncode(StrConv(surgerDT.Rows(0)("PSC_REMARKS"), VbStrConv.ProperCase)))
+                        sbRemarks.AppendLine(HttpUtility.HtmlEncode(StrConv(surgerDT.Rows(0)("PSC_REMARKS"), VbStrConv.ProperCase)))
                     End If
-                    PatientAddresstr.AppendLine("</td>")
-                    PatientAddresstr.AppendLine("</tr>")
+                    sbRemarks.AppendLine("</td>")
+                    sbRemarks.AppendLine("</tr>")
                 Else
                     _FileData = _FileData.Replace("[SRemarks]", "")
                 End If
-                PatientAddresstr.AppendLine("</table>")
-                _FileData = _FileData.Replace("[SRemarks]", PatientAddresstr.ToString())
+                sbRemarks.AppendLine("</table>")
+                _FileData = _FileData.Replace("[SRemarks]", sbRemarks.ToString())
 
             End If
 

@@ -42,7 +42,7 @@ Partial Class Theatre_THprint
             Dim sContent As String
             Dim dvLocation As DataView
             Dim LocationDt As DataTable
-            Dim strLocation As String
+            Dim bookingNumbers As String
             Dim dtAnaestAndSurgens As DataTable
             Dim dRw As DataRow
             Dim dr As DataRow()
@@ -78,7 +78,7 @@ Partial Class Theatre_THprint
                 ' heading per theatre, with all of that theatre's bookings gathered under it.
                 LocationDt = dvLocation.ToTable(True, "TheatreDesc")
 
-                strLocation = ""
+                bookingNumbers = ""
                 ctr = 0
 
                 For Each dRw In LocationDt.Rows
@@ -99,16 +99,16 @@ Partial Class Theatre_THprint
                     cnt = 0
                     For Each dr1 As DataRow In dr
                         If ctr = 0 Then
-                            strLocation = "'" + dr1("TbSlno") + "'"
+                            bookingNumbers = "'" + dr1("TbSlno") + "'"
                             ctr = ctr + 1
                         Else
-                            strLocation = strLocation + "," + "'" + dr1("TbSlno") + "'"
+                            bookingNumbers = bookingNumbers + "," + "'" + dr1("TbSlno") + "'"
                         End If
                     Next
                     ' One call fetches the staff, equipment and diagnosis rows for the listed
                     ' bookings. Each booking then picks out its own rows below by filtering on
                     ' TB_SLNO, instead of querying once per booking.
-                    dtAnaestAndSurgens = New Cylaza.Sysatro.CAS.Domain.TheaterBLL().GetAnaestAndSurgensForBookingInfo(Trim(Session("HoCode")), strLocation)
+                    dtAnaestAndSurgens = New Cylaza.Sysatro.CAS.Domain.TheaterBLL().GetAnaestAndSurgensForBookingInfo(Trim(Session("HoCode")), bookingNumbers)
 
 
                     For Each dr1 As DataRow In dr

@@ -14,11 +14,11 @@ Partial Class Theatre_THprint
 
     Public Function FixSternalVisiblity() As Boolean
         ' The setting is looked up by the session's trimmed hospital code.
-        Dim blnSternalVisibleText As Object = New Cylaza.Sysatro.CAS.Domain.TheaterBLL().GetSternalVisibleStatus(Trim(Session("HoCode")))
+        Dim sternalVisibleText As Object = New Cylaza.Sysatro.CAS.Domain.TheaterBLL().GetSternalVisibleStatus(Trim(Session("HoCode")))
 
         ' Nothing or empty gives False; lower-case "y" passes, but "Yes" or a padded " Y" does
         ' not.
-        If Not IsNothing(blnSternalVisibleText) AndAlso Len(blnSternalVisibleText.ToString) > 0 AndAlso blnSternalVisibleText.ToString.ToUpper() = "Y" Then
+        If Not IsNothing(sternalVisibleText) AndAlso Len(sternalVisibleText.ToString) > 0 AndAlso sternalVisibleText.ToString.ToUpper() = "Y" Then
             Return True
         Else
             Return False

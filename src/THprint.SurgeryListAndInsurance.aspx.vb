@@ -14,12 +14,12 @@ Partial Class Theatre_THprint
     Protected Sub btnOk_ServerClick(sender As Object, e As EventArgs) Handles btnOk.ServerClick
         Dim count As Integer = 0
         Dim SrSlno As String = ""
-        For ciniLoop As Integer = 0 To rptSurgeryList.Items.Count - 1
+        For itemIndex As Integer = 0 To rptSurgeryList.Items.Count - 1
 
-            If CType(rptSurgeryList.Items(ciniLoop).FindControl("chkAddSurgery"), HtmlInputCheckBox).Checked = True Then
+            If CType(rptSurgeryList.Items(itemIndex).FindControl("chkAddSurgery"), HtmlInputCheckBox).Checked = True Then
                 ' Each checked number is followed by a comma, so the list always ends with one.
                 ' For example, picking 12 and 15 gives "12,15,".
-                SrSlno = SrSlno + CType(rptSurgeryList.Items(ciniLoop).FindControl("hidSrSlno"), HtmlInputHidden).Value & ","
+                SrSlno = SrSlno + CType(rptSurgeryList.Items(itemIndex).FindControl("hidSrSlno"), HtmlInputHidden).Value & ","
                 count = count + 1
             End If
         Next

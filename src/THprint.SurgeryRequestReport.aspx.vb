@@ -113,10 +113,10 @@ Partial Class Theatre_THprint
             End If
             allText = allText.Replace("[AdmitingDiagnosis]", DiagSb.ToString())
             Dim allergData As AllergiesBLL = New AllergiesBLL()
-            Dim drSympt As System.Data.DataTable = New System.Data.DataTable
+            Dim otherAllergyData As System.Data.DataTable = New System.Data.DataTable
             DiagSb.Clear()
             ptNoData = allergData.RetrieveAsDt(Request("PT_NO"), 50, "D")
-            drSympt = allergData.RetrieveAsDt(Request("PT_NO"), 50, "X")
+            otherAllergyData = allergData.RetrieveAsDt(Request("PT_NO"), 50, "X")
             If (ptNoData.Rows.Count > 0) Then
                 DiagSb.AppendLine(" <table class='TableData' style='width:100%;'>")
             End If
@@ -131,21 +131,21 @@ Partial Class Theatre_THprint
                 DiagSb.AppendLine(" </table>")
             End If
 
-            If (drSympt.Rows.Count > 0) Then
+            If (otherAllergyData.Rows.Count > 0) Then
                 DiagSb.AppendLine(" <table class='TableData' style='width:100%;'>")
             End If
-            For Each dr1 As DataRow In drSympt.Rows
+            For Each dr1 As DataRow In otherAllergyData.Rows
                 DiagSb.AppendLine(" <tr>")
                 If ((dr1("ALGYTYPE").ToString().Trim().Length > 0) And (dr1("OtherAllergy").ToString().Trim().Length > 0)) Then
                     DiagSb.AppendLine(" <td>" + "'" + HtmlText(StrConv((dr1("ALGYTYPE") & " (" & dr1("OtherAllergy") & ") "), VbStrConv.ProperCase, 0)) & "'" + "</td>")
                 End If
                 DiagSb.AppendLine(" </tr>")
             Next
-            If (drSympt.Rows.Count > 0) Then
+            If (otherAllergyData.Rows.Count > 0) Then
                 DiagSb.AppendLine(" </table>")
             End If
 
-            If ((drSympt.Rows.Count > 0) Or (ptNoData.Rows.Count > 0)) Then
+            If ((otherAllergyData.Rows.Count > 0) Or (ptNoData.Rows.Count > 0)) Then
                 allText = allText.Replace("[Allergies]", DiagSb.ToString())
             Else
                 allText = allText.Replace("[Allergies]", "")

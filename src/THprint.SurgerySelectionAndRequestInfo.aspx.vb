@@ -56,8 +56,8 @@ Partial Public Class Theatre_THprint
             Gender = ""
             str_header = ""
             path = Server.MapPath("~") & "/html/"
-            Dim dirInfo As New IO.FileInfo(path & "THSurgeryReqDetails.htm")
-            Dim objStreamReader As StreamReader = dirInfo.OpenText
+            Dim templateFile As New IO.FileInfo(path & "THSurgeryReqDetails.htm")
+            Dim objStreamReader As StreamReader = templateFile.OpenText
             ' The template is decoded once here. Each value put into it below is HTML-encoded
             ' separately.
             str_header = Server.HtmlDecode(objStreamReader.ReadToEnd)
