@@ -28,7 +28,7 @@ Partial Class Theatre_THprint
     ''' </summary>
     Sub FillAnaestAndSurgens(ByRef _FileData As String, ByVal TBslno As String)
         Try
-            Dim dtDetails As New DataTable
+            Dim dtDetails As DataTable
             Dim DtTempAnesth As New DataTable
             ' Running number for the current section. The four surgeon groups share it, so one
             ' chief and two assistants print as 1, 2, 3.

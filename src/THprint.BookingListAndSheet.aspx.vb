@@ -130,7 +130,7 @@ Partial Class Theatre_THprint
     ''' fills [BHospitalName], "P" blanks it, and any other value leaves that token in place.
     ''' </summary>
     Private Function HospitalInformationIncReport(ByRef _FileData As String, ByVal processType As String) As Boolean
-        Dim hospitalDt As New DataTable
+        Dim hospitalDt As DataTable
         Dim objhosbll As New Cylaza.Sysatro.CAS.Domain.HospitalBLL
         hospitalDt = objhosbll.RetrieveAsDt()
 
@@ -247,7 +247,7 @@ Partial Class Theatre_THprint
     Public Sub FillPatientInfo(ByRef _FileData As String, ByVal PatientNo As String)
         Try
             Dim sbRemarks As New StringBuilder
-            Dim dtpatinfo As New DataTable
+            Dim dtpatinfo As DataTable
 
             Dim StrMode As String = ""
             Dim SerialNo As String = ""

@@ -23,7 +23,7 @@ Partial Class Theatre_THprint
     ''' </summary>
     Public Sub GetDiagnosisDetails(ByRef _FileData As String, ByVal TBslno As String)
         Try
-            Dim DiagnosisDet As New DataTable
+            Dim DiagnosisDet As DataTable
             Dim tSNo As Integer = 0
             Dim StrBuilderDiagnosis As New StringBuilder
 

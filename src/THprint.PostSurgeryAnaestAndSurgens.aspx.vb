@@ -25,7 +25,7 @@ Partial Class Theatre_THprint
         ' section is a heading plus a numbered table, and a section with no rows is replaced with
         ' an empty string.
         Try
-            Dim dtPostSurgeryAnaestAndSurgens As New DataTable
+            Dim dtPostSurgeryAnaestAndSurgens As DataTable
             Dim dtCheifSurgAnds As New DataTable
             Dim intloopcounter As Integer
             intloopcounter = 0

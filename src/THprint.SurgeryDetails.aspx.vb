@@ -23,8 +23,8 @@ Partial Class Theatre_THprint
     Public Sub FillSurgeryDetails(ByRef _FileData As String, ByVal TBslno As String)
         Try
             Dim strDesc As String
-            Dim _tableT As New DataTable()
-            Dim _tableO As New DataTable()
+            Dim _tableT As DataTable
+            Dim _tableO As DataTable
             Dim sbDetails As New StringBuilder()
             ' Single quotes are doubled so the number stays inside its SQL literal; for example,
             ' 12'3 becomes '12''3'.

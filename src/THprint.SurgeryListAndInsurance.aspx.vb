@@ -70,11 +70,10 @@ Partial Class Theatre_THprint
     Public Sub fillInsuranceDetails(ByRef _FileData As String, ByVal ptno As String, Optional ByVal ipop As String = "", Optional ByVal vscslno As String = "")
         Try
 
-            Dim dtInsurance As New DataTable
+            Dim dtInsurance As DataTable
             Dim sbInsurance As New StringBuilder
             dtInsurance = New TheaterBLL().GetInsurancePatient(ptno, ipop, vscslno)
             Dim count As Integer = 0
-            sbInsurance = New StringBuilder
             sbInsurance.AppendLine("<table style='width: 100%;' cellspacing='0' class='CommonTable'>")
             sbInsurance.AppendLine("<tr>")
 

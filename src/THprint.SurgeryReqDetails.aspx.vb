@@ -30,7 +30,7 @@ Partial Class Theatre_THprint
             Dim objPatBLL As New PatientBLL
             Dim objInPatientBLL As New InPatientBLL
             Dim dtIP As DataTable
-            Dim dtPatSgrReqInfo As New DataTable
+            Dim dtPatSgrReqInfo As DataTable
             Dim objTheaterBLL As New TheaterBLL
             Dim content As String = ""
             ' The template is read from the html folder under the site root; a missing file ends
@@ -324,7 +324,7 @@ Partial Class Theatre_THprint
                 strBuilder.AppendLine("</td>")
                 strBuilder.AppendLine("</tr>")
 
-                Dim dtPatParamInfo As New DataTable
+                Dim dtPatParamInfo As DataTable
                 ' Two settings per HoCode decide which sections print. MHC_THSREQADMNTYPE = "Y"
                 ' adds Admission Type and MHC_THSREQOTHERDETAILS = "Y" adds Other Details.
                 dtPatParamInfo = objTheaterBLL.GetsurgreqparmList(Trim(Session("HoCode")))

@@ -251,7 +251,7 @@ Partial Class Theatre_THprint
                     strsurgery.AppendLine(HttpUtility.HtmlEncode(strRemark))
                     strsurgery.AppendLine("</td>")
                     strsurgery.AppendLine("</tr>")
-                    Dim objparm As New DataTable
+                    Dim objparm As DataTable
 
                     ' The options come from Session("HoCode") and are fetched again for every
                     ' request in the loop. Each block below is turned on only when its flag equals

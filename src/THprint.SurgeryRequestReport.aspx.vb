@@ -113,7 +113,7 @@ Partial Class Theatre_THprint
             End If
             allText = allText.Replace("[AdmitingDiagnosis]", DiagSb.ToString())
             Dim allergData As AllergiesBLL = New AllergiesBLL()
-            Dim otherAllergyData As System.Data.DataTable = New System.Data.DataTable
+            Dim otherAllergyData As System.Data.DataTable
             DiagSb.Clear()
             ptNoData = allergData.RetrieveAsDt(Request("PT_NO"), 50, "D")
             otherAllergyData = allergData.RetrieveAsDt(Request("PT_NO"), 50, "X")
@@ -150,7 +150,7 @@ Partial Class Theatre_THprint
             Else
                 allText = allText.Replace("[Allergies]", "")
             End If
-            Dim areq As System.Data.DataTable = New System.Data.DataTable()
+            Dim areq As System.Data.DataTable
             Dim Accomodation As String = ""
 
             areq = srBLL.GetSurgeryRequestDetails(Request("SrSlno"))
