@@ -11,7 +11,7 @@ Partial Class Theatre_THprint
     ''' unfilled.
     ''' </summary>
     Public Sub BookListPrint(ByVal slnos As String, ByVal frmdtstr As String, ByVal todtstr As String, ByVal toname As String)
-        Dim dt As New DataTable
+        Dim dt As DataTable
         Dim sbuilderBookingList As New StringBuilder
         Dim objGenFunction As New GenFunction
 

@@ -24,7 +24,7 @@ Partial Class Theatre_THprint
         Dim sb As StringBuilder
         Dim fDate As Date
         Dim tDate As Date
-        Dim dtCommon = New DataTable
+        Dim dtCommon As DataTable
         sb = New StringBuilder
         objGenFunction = New GenFunction
 
@@ -89,8 +89,6 @@ Partial Class Theatre_THprint
                     sb.AppendLine("<tr>")
                     sb.AppendLine("<td  class='TAL' colspan='9'> <b>" & HtmlText(dRw("TheatreDesc")) & "</b></td>")
                     sb.AppendLine("</tr>")
-                    dtAnaestAndSurgens = New DataTable()
-                    dtSurgen = New DataTable()
 
 
 

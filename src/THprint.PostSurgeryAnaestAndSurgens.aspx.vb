@@ -320,7 +320,6 @@ Partial Class Theatre_THprint
 
                 'Start Procedure
                 intloopcounter = 0
-                dtCheifSurgAnds = New DataTable
                 PostSurgeryAnaestAndSurgensStringbuild = New System.Text.StringBuilder
 
                 PostSurgeryAnaestAndSurgensStringbuild.AppendLine("<h2 style='text-transform:none;font-weight: 600;' class='PrintSubTitle'>Procedure(s)</h2>")
